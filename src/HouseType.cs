@@ -1,0 +1,8 @@
+namespace Game;
+
+public enum HouseType
+{
+    Row,
+    Asc,
+    Des
+}
