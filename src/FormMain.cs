@@ -1,0 +1,225 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Game
+{
+
+    public class FormMain : Form
+    {
+
+        // Form overrides dispose to clean up the component list.
+        [System.Diagnostics.DebuggerNonUserCode()]
+        protected override void Dispose(bool disposing)
+        {
+            try
+            {
+                if (disposing && components is object)
+                {
+                    components.Dispose();
+                }
+            }
+            finally
+            {
+                base.Dispose(disposing);
+            }
+        }
+
+        private System.ComponentModel.IContainer components = null;
+
+        private void InitializeComponent()
+        {
+            _menuStrip = new MenuStrip();
+            _menuHelp = new ToolStripMenuItem();
+            _menuHelpAbout = new ToolStripMenuItem();
+            _statusStrip = new StatusStrip();
+            _statusMode = new ToolStripStatusLabel();
+            _statusCount = new ToolStripStatusLabel();
+            _statusMessage = new ToolStripStatusLabel();
+            _menuStrip.SuspendLayout();
+            _statusStrip.SuspendLayout();
+            SuspendLayout();
+            // 
+            // MenuStrip
+            // 
+            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuHelp });
+            _menuStrip.Location = new Point(0, 0);
+            _menuStrip.Name = "_menuStrip";
+            _menuStrip.Size = new Size(462, 24);
+            _menuStrip.TabIndex = 0;
+            // 
+            // MenuHelp
+            // 
+            _menuHelp.DropDownItems.AddRange(new ToolStripItem[] { _menuHelpAbout });
+            _menuHelp.Name = "_menuHelp";
+            _menuHelp.Text = "&Help";
+            // 
+            // MenuHelpAbout
+            // 
+            _menuHelpAbout.Name = "_menuHelpAbout";
+            _menuHelpAbout.Text = "&About RendaLio...";
+            _menuHelpAbout.Click += new EventHandler(MenuHelpAbout_Click);
+            // 
+            // StatusStrip
+            // 
+            _statusStrip.Items.AddRange(new ToolStripItem[] { _statusMode, _statusCount, _statusMessage });
+            _statusStrip.Location = new Point(0, 478);
+            _statusStrip.Name = "_statusStrip";
+            _statusStrip.Size = new Size(462, 22);
+            _statusStrip.SizingGrip = false;
+            _statusStrip.TabIndex = 1;
+            // 
+            // StatusMode
+            // 
+            _statusMode.Name = "_statusMode";
+            _statusMode.AutoSize = false;
+            _statusMode.Size = new Size(100, 17);
+            _statusMode.TextAlign = ContentAlignment.MiddleLeft;
+            // 
+            // StatusCount
+            // 
+            _statusCount.Name = "_statusCount";
+            _statusCount.AutoSize = false;
+            _statusCount.Size = new Size(50, 17);
+            // 
+            // StatusMessage
+            // 
+            _statusMessage.Name = "_statusMessage";
+            _statusMessage.Spring = true;
+            _statusMessage.TextAlign = ContentAlignment.MiddleLeft;
+            // 
+            // FormMain
+            // 
+            ClientSize = new Size(462, 500);
+            DoubleBuffered = true;
+            Controls.Add(_statusStrip);
+            Controls.Add(_menuStrip);
+            FormBorderStyle = FormBorderStyle.FixedSingle;
+            Icon = Properties.Resources.RendaLio;
+            MainMenuStrip = _menuStrip;
+            MaximizeBox = false;
+            Name = "FormMain";
+            StartPosition = FormStartPosition.CenterScreen;
+            Text = Language.RendaLio;
+            Paint += new PaintEventHandler(FormMain_Paint);
+            MouseDown += new MouseEventHandler(FormMain_MouseDown);
+            _menuStrip.ResumeLayout(false);
+            _menuStrip.PerformLayout();
+            _statusStrip.ResumeLayout(false);
+            _statusStrip.PerformLayout();
+            ResumeLayout(false);
+            PerformLayout();
+        }
+
+        public FormMain() : base()
+        {
+            InitializeComponent();
+
+            _puzzle = new Puzzle();
+            _puzzle.SelectedChanged += new Puzzle.SelectedChangedEventHandler(Puzzle_SelectedChanged);
+            _puzzle.PlacementCountChanged += new Puzzle.PlacementCountChangedEventHandler(ShowStatus);
+            _puzzle.ModeChanged += new Puzzle.ModeChangedEventHandler(ShowStatus);
+            ShowStatus();
+        }
+
+        private Puzzle _puzzle;
+        private MenuStrip _menuStrip;
+        private ToolStripMenuItem _menuHelp;
+        private ToolStripMenuItem _menuHelpAbout;
+        private StatusStrip _statusStrip;
+        private ToolStripStatusLabel _statusMode;
+        private ToolStripStatusLabel _statusCount;
+        private ToolStripStatusLabel _statusMessage;
+
+        private void ShowStatus()
+        {
+            _statusMode.Text = _puzzle.Mode == Mode.Solved ? Language.PuzzleSolved : _puzzle.Mode.ToString();
+            _statusCount.Text = _puzzle.DigitsPlaced + "/" + Puzzle.CellCount;
+        }
+
+        private void PaintChanged()
+        {
+            using (Graphics g = CreateGraphics())
+                _puzzle.PaintChanged(g);
+        }
+
+        // The whole board is drawn again: under Mono a cell painted over the old selection
+        // keeps a trace of its red outline.
+        private void Puzzle_SelectedChanged()
+        {
+            Invalidate();
+        }
+
+        private void FormMain_Paint(object sender, PaintEventArgs e)
+        {
+            _puzzle.Paint(e.Graphics);
+        }
+
+        private void FormMain_MouseDown(object sender, MouseEventArgs e)
+        {
+            if (e.Button != MouseButtons.Left)
+                return;
+
+            foreach (Cell cell in _puzzle.Cells)
+                if (cell.IsHit(e.X, e.Y))
+                {
+                    _puzzle.SetSelected(cell);
+                    return;
+                }
+        }
+
+        protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+        {
+            Cell selected = _puzzle.Selected;
+            switch (keyData)
+            {
+                case Keys.Left:
+                    _puzzle.SetSelected(selected.CellLeft);
+                    return true;
+                case Keys.Right:
+                    _puzzle.SetSelected(selected.CellRight);
+                    return true;
+                case Keys.Up:
+                    _puzzle.SetSelected(selected.CellUp);
+                    return true;
+                case Keys.Down:
+                    _puzzle.SetSelected(selected.CellDown);
+                    return true;
+                case Keys.Tab:
+                    _puzzle.SetSelected(selected.CellNext);
+                    return true;
+                case Keys.Shift | Keys.Tab:
+                    _puzzle.SetSelected(selected.CellPrevious);
+                    return true;
+            }
+
+            int digit = DigitOf(keyData);
+            if (digit > 0)
+            {
+                if (selected.Digit == 0 && selected.Candidates[digit - 1].Available)
+                {
+                    selected.SetDigit(digit);
+                    PaintChanged();
+                }
+                return true;
+            }
+            return base.ProcessCmdKey(ref msg, keyData);
+        }
+
+        // The digit of a top row or keypad digit key, else -1.
+        private static int DigitOf(Keys key)
+        {
+            if (key >= Keys.D0 && key <= Keys.D9)
+                return key - Keys.D0;
+            if (key >= Keys.NumPad0 && key <= Keys.NumPad9)
+                return key - Keys.NumPad0;
+            return -1;
+        }
+
+        private void MenuHelpAbout_Click(object sender, EventArgs e)
+        {
+            using (AboutRendaLio about = new AboutRendaLio())
+                about.ShowDialog(this);
+        }
+    }
+}

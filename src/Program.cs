@@ -1,0 +1,17 @@
+using System;
+using System.Windows.Forms;
+
+namespace Game
+{
+
+    public static class Program
+    {
+        [STAThread]
+        public static void Main()
+        {
+            Application.EnableVisualStyles();
+            Application.SetCompatibleTextRenderingDefault(false);
+            Application.Run(new FormMain());
+        }
+    }
+}
