@@ -30,6 +30,8 @@ namespace Game
         private void InitializeComponent()
         {
             _menuStrip = new MenuStrip();
+            _menuFile = new ToolStripMenuItem();
+            _menuEdit = new ToolStripMenuItem();
             _menuHelp = new ToolStripMenuItem();
             _menuHelpAbout = new ToolStripMenuItem();
             _statusStrip = new StatusStrip();
@@ -42,11 +44,35 @@ namespace Game
             // 
             // MenuStrip
             // 
-            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuHelp });
+            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuHelp });
             _menuStrip.Location = new Point(0, 0);
             _menuStrip.Name = "_menuStrip";
             _menuStrip.Size = new Size(462, 24);
             _menuStrip.TabIndex = 0;
+            // 
+            // MenuFile
+            // 
+            _menuFile.DropDownItems.AddRange(new ToolStripItem[] {
+                new ToolStripMenuItem("&New", null, MenuFileNew_Click),
+                new ToolStripMenuItem("&Open...", null, MenuFileOpen_Click),
+                new ToolStripMenuItem("&Save...", null, MenuFileSave_Click),
+                new ToolStripSeparator(),
+                new ToolStripMenuItem("E&xit", null, MenuFileExit_Click) });
+            _menuFile.Name = "_menuFile";
+            _menuFile.Text = "&File";
+            // 
+            // MenuEdit
+            // 
+            _menuEdit.DropDownItems.AddRange(new ToolStripItem[] {
+                new ToolStripMenuItem("Copy &givens", null, MenuEditCopy_Click) { Tag = new Func<string>(_puzzle.CopyGivensToString) },
+                new ToolStripMenuItem("Copy givens with &solution", null, MenuEditCopy_Click) { Tag = new Func<string>(_puzzle.CopyMergedToString) },
+                new ToolStripMenuItem("Copy &filled", null, MenuEditCopy_Click) { Tag = new Func<string>(_puzzle.CopyFilledToString) },
+                new ToolStripMenuItem("Copy pencil &marks", null, MenuEditCopy_Click) { Tag = new Func<string>(_puzzle.CopyMarksToString) },
+                new ToolStripMenuItem("Copy givens as &text grid", null, MenuEditCopy_Click) { Tag = new Func<string>(_puzzle.CopyGivensToTextGrid) },
+                new ToolStripSeparator(),
+                new ToolStripMenuItem("&Paste", null, MenuEditPaste_Click) });
+            _menuEdit.Name = "_menuEdit";
+            _menuEdit.Text = "&Edit";
             // 
             // MenuHelp
             // 
@@ -113,9 +139,9 @@ namespace Game
 
         public FormMain() : base()
         {
+            _puzzle = new Puzzle();
             InitializeComponent();
 
-            _puzzle = new Puzzle();
             _puzzle.SelectedChanged += new Puzzle.SelectedChangedEventHandler(Puzzle_SelectedChanged);
             _puzzle.PlacementCountChanged += new Puzzle.PlacementCountChangedEventHandler(ShowStatus);
             _puzzle.ModeChanged += new Puzzle.ModeChangedEventHandler(ShowStatus);
@@ -124,6 +150,8 @@ namespace Game
 
         private Puzzle _puzzle;
         private MenuStrip _menuStrip;
+        private ToolStripMenuItem _menuFile;
+        private ToolStripMenuItem _menuEdit;
         private ToolStripMenuItem _menuHelp;
         private ToolStripMenuItem _menuHelpAbout;
         private StatusStrip _statusStrip;
@@ -214,6 +242,68 @@ namespace Game
             if (key >= Keys.NumPad0 && key <= Keys.NumPad9)
                 return key - Keys.NumPad0;
             return -1;
+        }
+
+        // After New, Open, Paste and the Puzzle menu: the whole board and the status strip again.
+        private void ShowBoard(string message)
+        {
+            Invalidate();
+            ShowStatus();
+            _statusMessage.Text = message;
+        }
+
+        private void MenuFileNew_Click(object sender, EventArgs e)
+        {
+            _puzzle.Reset(false);
+            ShowBoard(string.Empty);
+        }
+
+        private void MenuFileOpen_Click(object sender, EventArgs e)
+        {
+            using (OpenFileDialog dialog = new OpenFileDialog())
+            {
+                dialog.Filter = "All files (*.*)|*.*";
+                if (dialog.ShowDialog(this) != DialogResult.OK)
+                    return;
+                if (_puzzle.OpenFromFile(dialog.FileName))
+                    ShowBoard(System.IO.Path.GetFileName(dialog.FileName));
+                else
+                    _statusMessage.Text = "Not a puzzle: " + System.IO.Path.GetFileName(dialog.FileName);
+            }
+        }
+
+        private void MenuFileSave_Click(object sender, EventArgs e)
+        {
+            using (SaveFileDialog dialog = new SaveFileDialog())
+            {
+                dialog.Filter = "All files (*.*)|*.*";
+                dialog.FileName = _puzzle.FileName;
+                if (dialog.ShowDialog(this) != DialogResult.OK)
+                    return;
+                _puzzle.SaveToFile(dialog.FileName);
+                _statusMessage.Text = "Saved " + System.IO.Path.GetFileName(dialog.FileName);
+            }
+        }
+
+        private void MenuFileExit_Click(object sender, EventArgs e)
+        {
+            Close();
+        }
+
+        // Each copy item holds the Puzzle method that makes its text.
+        private void MenuEditCopy_Click(object sender, EventArgs e)
+        {
+            ToolStripMenuItem item = (ToolStripMenuItem)sender;
+            Clipboard.SetText(((Func<string>)item.Tag)());
+            _statusMessage.Text = "Copied to the clipboard";
+        }
+
+        private void MenuEditPaste_Click(object sender, EventArgs e)
+        {
+            if (_puzzle.OpenFromString(Clipboard.GetText(), string.Empty))
+                ShowBoard("Pasted");
+            else
+                _statusMessage.Text = "The clipboard holds no puzzle";
         }
 
         private void MenuHelpAbout_Click(object sender, EventArgs e)

@@ -945,8 +945,8 @@ namespace Game
 
                 for (int j = 0; j <= this.Rows[i].Size - 1; j++)
 
-                    if (this.Rows[i].Members[j].Cell.Digit > 0)
-                        text = text + "| " + this.Rows[i].Members[j].Cell.Digit.ToString() + " ";
+                    if (this.Rows[i].Members[j].Cell.Given > 0)
+                        text = text + "| " + this.Rows[i].Members[j].Cell.Given.ToString() + " ";
                     else
                         text += "| . ";                
                 
