@@ -137,7 +137,6 @@ namespace Game
 
         public void ResetDLX()
         {
-            Available = true;
             NodeCel.Enable(Puzzle.Random.Next());
             NodeRow.Enable(Puzzle.Random.Next());
             NodeAsc.Enable(Puzzle.Random.Next());

@@ -32,6 +32,9 @@ namespace Game
             _menuStrip = new MenuStrip();
             _menuFile = new ToolStripMenuItem();
             _menuEdit = new ToolStripMenuItem();
+            _menuPuzzle = new ToolStripMenuItem();
+            _menuPuzzleGenerate = new ToolStripMenuItem();
+            _menuPuzzleSymmetry = new ToolStripMenuItem();
             _menuHelp = new ToolStripMenuItem();
             _menuHelpAbout = new ToolStripMenuItem();
             _statusStrip = new StatusStrip();
@@ -44,7 +47,7 @@ namespace Game
             // 
             // MenuStrip
             // 
-            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuHelp });
+            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuPuzzle, _menuHelp });
             _menuStrip.Location = new Point(0, 0);
             _menuStrip.Name = "_menuStrip";
             _menuStrip.Size = new Size(462, 24);
@@ -74,6 +77,31 @@ namespace Game
             _menuEdit.Name = "_menuEdit";
             _menuEdit.Text = "&Edit";
             // 
+            // MenuPuzzle
+            // 
+            _menuPuzzle.DropDownItems.AddRange(new ToolStripItem[] {
+                new ToolStripMenuItem("&Validate", null, MenuPuzzleValidate_Click),
+                _menuPuzzleGenerate,
+                _menuPuzzleSymmetry,
+                new ToolStripMenuItem("Random &solution", null, MenuPuzzleRandomSolution_Click),
+                new ToolStripMenuItem("&Restart", null, MenuPuzzleRestart_Click) });
+            _menuPuzzle.Name = "_menuPuzzle";
+            _menuPuzzle.Text = "&Puzzle";
+            // 
+            // MenuPuzzleGenerate
+            // 
+            for (int level = 1; level <= 3; level++)
+                _menuPuzzleGenerate.DropDownItems.Add(new ToolStripMenuItem("Level &" + level, null, MenuPuzzleGenerate_Click) { Tag = level });
+            _menuPuzzleGenerate.Name = "_menuPuzzleGenerate";
+            _menuPuzzleGenerate.Text = "&Generate";
+            // 
+            // MenuPuzzleSymmetry
+            // 
+            foreach (SymmetryType type in Enum.GetValues(typeof(SymmetryType)))
+                _menuPuzzleSymmetry.DropDownItems.Add(new ToolStripMenuItem(type.ToString(), null, MenuPuzzleSymmetry_Click) { Tag = type, Checked = type == SymmetryType.None });
+            _menuPuzzleSymmetry.Name = "_menuPuzzleSymmetry";
+            _menuPuzzleSymmetry.Text = "S&ymmetry";
+            // 
             // MenuHelp
             // 
             _menuHelp.DropDownItems.AddRange(new ToolStripItem[] { _menuHelpAbout });
@@ -98,15 +126,10 @@ namespace Game
             // StatusMode
             // 
             _statusMode.Name = "_statusMode";
-            _statusMode.AutoSize = false;
-            _statusMode.Size = new Size(100, 17);
-            _statusMode.TextAlign = ContentAlignment.MiddleLeft;
             // 
             // StatusCount
             // 
             _statusCount.Name = "_statusCount";
-            _statusCount.AutoSize = false;
-            _statusCount.Size = new Size(50, 17);
             // 
             // StatusMessage
             // 
@@ -152,6 +175,9 @@ namespace Game
         private MenuStrip _menuStrip;
         private ToolStripMenuItem _menuFile;
         private ToolStripMenuItem _menuEdit;
+        private ToolStripMenuItem _menuPuzzle;
+        private ToolStripMenuItem _menuPuzzleGenerate;
+        private ToolStripMenuItem _menuPuzzleSymmetry;
         private ToolStripMenuItem _menuHelp;
         private ToolStripMenuItem _menuHelpAbout;
         private StatusStrip _statusStrip;
@@ -304,6 +330,49 @@ namespace Game
                 ShowBoard("Pasted");
             else
                 _statusMessage.Text = "The clipboard holds no puzzle";
+        }
+
+        private void MenuPuzzleValidate_Click(object sender, EventArgs e)
+        {
+            if (_puzzle.ValidatePuzzle())
+            {
+                _puzzle.SetMode(Mode.Play);
+                ShowBoard("The puzzle is valid: play");
+            }
+            else
+                ShowBoard("The puzzle has no single solution");
+        }
+
+        private void MenuPuzzleGenerate_Click(object sender, EventArgs e)
+        {
+            int level = (int)((ToolStripMenuItem)sender).Tag;
+            _puzzle.FindRandomPuzzle(level);
+            _puzzle.SetMode(Mode.Play);
+            ShowBoard("Level " + level + ", symmetry " + _puzzle.Symmetry.Type);
+        }
+
+        private void MenuPuzzleSymmetry_Click(object sender, EventArgs e)
+        {
+            foreach (ToolStripMenuItem item in _menuPuzzleSymmetry.DropDownItems)
+                item.Checked = item == sender;
+            _puzzle.SelectSymmetry((SymmetryType)((ToolStripMenuItem)sender).Tag);
+        }
+
+        private void MenuPuzzleRandomSolution_Click(object sender, EventArgs e)
+        {
+            _puzzle.Reset(false);
+            _puzzle.FindRandomSolution();
+            ShowBoard(string.Empty);
+        }
+
+        // Restart leaves Setup mode: a puzzle in play is played again, unless its givens fill the board.
+        private void MenuPuzzleRestart_Click(object sender, EventArgs e)
+        {
+            bool playing = _puzzle.Mode != Mode.Setup;
+            _puzzle.Restart();
+            if (playing && _puzzle.Mode == Mode.Setup)
+                _puzzle.SetMode(Mode.Play);
+            ShowBoard(string.Empty);
         }
 
         private void MenuHelpAbout_Click(object sender, EventArgs e)

@@ -442,7 +442,7 @@ namespace Game
             this.ValidateStep();
             this.IsValidated = false;
 
-            if (this.SolutionCount > 1)
+            if (this.SolutionCount != 1)
                 return false;
 
             this.Restart();
