@@ -35,6 +35,7 @@ namespace Game
             _menuPuzzle = new ToolStripMenuItem();
             _menuPuzzleGenerate = new ToolStripMenuItem();
             _menuPuzzleSymmetry = new ToolStripMenuItem();
+            _menuHint = new ToolStripMenuItem();
             _menuHelp = new ToolStripMenuItem();
             _menuHelpAbout = new ToolStripMenuItem();
             _statusStrip = new StatusStrip();
@@ -47,7 +48,7 @@ namespace Game
             // 
             // MenuStrip
             // 
-            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuPuzzle, _menuHelp });
+            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuPuzzle, _menuHint, _menuHelp });
             _menuStrip.Location = new Point(0, 0);
             _menuStrip.Name = "_menuStrip";
             _menuStrip.Size = new Size(462, 24);
@@ -101,6 +102,15 @@ namespace Game
                 _menuPuzzleSymmetry.DropDownItems.Add(new ToolStripMenuItem(type.ToString(), null, MenuPuzzleSymmetry_Click) { Tag = type, Checked = type == SymmetryType.None });
             _menuPuzzleSymmetry.Name = "_menuPuzzleSymmetry";
             _menuPuzzleSymmetry.Text = "S&ymmetry";
+            // 
+            // MenuHint
+            // 
+            _menuHint.DropDownItems.AddRange(new ToolStripItem[] {
+                new ToolStripMenuItem("&Hint", null, MenuHintHint_Click),
+                new ToolStripMenuItem("&Step", null, MenuHintStep_Click),
+                new ToolStripMenuItem("S&core", null, MenuHintScore_Click) });
+            _menuHint.Name = "_menuHint";
+            _menuHint.Text = "H&int";
             // 
             // MenuHelp
             // 
@@ -178,6 +188,7 @@ namespace Game
         private ToolStripMenuItem _menuPuzzle;
         private ToolStripMenuItem _menuPuzzleGenerate;
         private ToolStripMenuItem _menuPuzzleSymmetry;
+        private ToolStripMenuItem _menuHint;
         private ToolStripMenuItem _menuHelp;
         private ToolStripMenuItem _menuHelpAbout;
         private StatusStrip _statusStrip;
@@ -373,6 +384,25 @@ namespace Game
             if (playing && _puzzle.Mode == Mode.Setup)
                 _puzzle.SetMode(Mode.Play);
             ShowBoard(string.Empty);
+        }
+
+        private void MenuHintHint_Click(object sender, EventArgs e)
+        {
+            _statusMessage.Text = _puzzle.GetStep(false);
+        }
+
+        private void MenuHintStep_Click(object sender, EventArgs e)
+        {
+            _statusMessage.Text = _puzzle.GetStep(true);
+            PaintChanged();
+        }
+
+        // Rated on a copy of the givens, so that the board on screen stays as it is.
+        private void MenuHintScore_Click(object sender, EventArgs e)
+        {
+            Puzzle rated = new Puzzle();
+            rated.OpenFromString(_puzzle.CopyGivensToString(), string.Empty);
+            MessageBox.Show(this, "Score: " + rated.GetScore(), "Score", MessageBoxButtons.OK, MessageBoxIcon.Information);
         }
 
         private void MenuHelpAbout_Click(object sender, EventArgs e)
