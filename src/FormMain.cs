@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace Game
@@ -36,6 +37,9 @@ namespace Game
             _menuPuzzleGenerate = new ToolStripMenuItem();
             _menuPuzzleSymmetry = new ToolStripMenuItem();
             _menuHint = new ToolStripMenuItem();
+            _menuView = new ToolStripMenuItem();
+            _menuViewMarkers = new ToolStripMenuItem();
+            _panelLeds = new Panel();
             _menuHelp = new ToolStripMenuItem();
             _menuHelpAbout = new ToolStripMenuItem();
             _statusStrip = new StatusStrip();
@@ -48,7 +52,7 @@ namespace Game
             // 
             // MenuStrip
             // 
-            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuPuzzle, _menuHint, _menuHelp });
+            _menuStrip.Items.AddRange(new ToolStripItem[] { _menuFile, _menuEdit, _menuPuzzle, _menuHint, _menuView, _menuHelp });
             _menuStrip.Location = new Point(0, 0);
             _menuStrip.Name = "_menuStrip";
             _menuStrip.Size = new Size(462, 24);
@@ -112,6 +116,19 @@ namespace Game
             _menuHint.Name = "_menuHint";
             _menuHint.Text = "H&int";
             // 
+            // MenuView
+            // 
+            _menuView.DropDownItems.AddRange(new ToolStripItem[] { _menuViewMarkers });
+            _menuView.Name = "_menuView";
+            _menuView.Text = "&View";
+            _menuView.DropDownOpening += new EventHandler(MenuView_DropDownOpening);
+            // 
+            // MenuViewMarkers
+            // 
+            _menuViewMarkers.Name = "_menuViewMarkers";
+            _menuViewMarkers.Text = "Show &markers";
+            _menuViewMarkers.Click += new EventHandler(MenuViewMarkers_Click);
+            // 
             // MenuHelp
             // 
             _menuHelp.DropDownItems.AddRange(new ToolStripItem[] { _menuHelpAbout });
@@ -123,6 +140,14 @@ namespace Game
             _menuHelpAbout.Name = "_menuHelpAbout";
             _menuHelpAbout.Text = "&About RendaLio...";
             _menuHelpAbout.Click += new EventHandler(MenuHelpAbout_Click);
+            // 
+            // PanelLeds
+            // 
+            _panelLeds.Location = new Point(145, 451);
+            _panelLeds.Name = "_panelLeds";
+            _panelLeds.Size = new Size(171, 24);
+            _panelLeds.TabIndex = 2;
+            _panelLeds.Paint += new PaintEventHandler(PanelLeds_Paint);
             // 
             // StatusStrip
             // 
@@ -151,6 +176,7 @@ namespace Game
             // 
             ClientSize = new Size(462, 500);
             DoubleBuffered = true;
+            Controls.Add(_panelLeds);
             Controls.Add(_statusStrip);
             Controls.Add(_menuStrip);
             FormBorderStyle = FormBorderStyle.FixedSingle;
@@ -189,6 +215,10 @@ namespace Game
         private ToolStripMenuItem _menuPuzzleGenerate;
         private ToolStripMenuItem _menuPuzzleSymmetry;
         private ToolStripMenuItem _menuHint;
+        private ToolStripMenuItem _menuView;
+        private ToolStripMenuItem _menuViewMarkers;
+        private Panel _panelLeds;
+        private Led.Painter[] _leds = Enumerable.Range(0, 9).Select(i => new Led.Painter(i)).ToArray();
         private ToolStripMenuItem _menuHelp;
         private ToolStripMenuItem _menuHelpAbout;
         private StatusStrip _statusStrip;
@@ -206,13 +236,31 @@ namespace Game
         {
             using (Graphics g = CreateGraphics())
                 _puzzle.PaintChanged(g);
+            _panelLeds.Invalidate();
         }
 
         // The whole board is drawn again: under Mono a cell painted over the old selection
         // keeps a trace of its red outline.
         private void Puzzle_SelectedChanged()
         {
-            Invalidate();
+            Invalidate(true);
+        }
+
+        // The selected cell's digits: green where required in one of its houses, orange where
+        // only possible, off where struck; all disabled once the cell holds a digit.
+        private void PanelLeds_Paint(object sender, PaintEventArgs e)
+        {
+            Cell cell = _puzzle.Selected;
+            for (int i = 0; i <= 8; i++)
+            {
+                Candidate candidate = cell.Candidates[i];
+                Led.Color color = Led.Color.Off;
+                if (cell.Digit > 0)
+                    color = Led.Color.Disabled;
+                else if (candidate.Available)
+                    color = candidate.IsRequired ? Led.Color.Green : Led.Color.Orange;
+                _leds[i].Paint(e.Graphics, color);
+            }
         }
 
         private void FormMain_Paint(object sender, PaintEventArgs e)
@@ -258,17 +306,29 @@ namespace Game
                     return true;
             }
 
-            int digit = DigitOf(keyData);
-            if (digit > 0)
+            Keys key = keyData & Keys.KeyCode;
+            int digit = DigitOf(key);
+            if (key == Keys.Oemplus || key == Keys.Add)
+                _puzzle.FilterDigitUp();
+            else if (key == Keys.OemMinus || key == Keys.Subtract)
+                _puzzle.FilterDigitDown();
+            else if (digit == 0 && keyData == key)
+                _puzzle.SetFilterDigit(0);
+            else if (digit > 0 && keyData == key)
             {
                 if (selected.Digit == 0 && selected.Candidates[digit - 1].Available)
-                {
                     selected.SetDigit(digit);
-                    PaintChanged();
-                }
-                return true;
             }
-            return base.ProcessCmdKey(ref msg, keyData);
+            else if (digit > 0 && keyData == (Keys.Control | key))
+            {
+                if (selected.Digit == 0)
+                    selected.Candidates[digit - 1].Toggle();
+            }
+            else
+                return base.ProcessCmdKey(ref msg, keyData);
+
+            PaintChanged();
+            return true;
         }
 
         // The digit of a top row or keypad digit key, else -1.
@@ -284,7 +344,7 @@ namespace Game
         // After New, Open, Paste and the Puzzle menu: the whole board and the status strip again.
         private void ShowBoard(string message)
         {
-            Invalidate();
+            Invalidate(true);
             ShowStatus();
             _statusMessage.Text = message;
         }
@@ -403,6 +463,17 @@ namespace Game
             Puzzle rated = new Puzzle();
             rated.OpenFromString(_puzzle.CopyGivensToString(), string.Empty);
             MessageBox.Show(this, "Score: " + rated.GetScore(), "Score", MessageBoxButtons.OK, MessageBoxIcon.Information);
+        }
+
+        private void MenuView_DropDownOpening(object sender, EventArgs e)
+        {
+            _menuViewMarkers.Checked = _puzzle.ShowMarkers;
+        }
+
+        private void MenuViewMarkers_Click(object sender, EventArgs e)
+        {
+            _puzzle.ToggleMarkers();
+            PaintChanged();
         }
 
         private void MenuHelpAbout_Click(object sender, EventArgs e)

@@ -302,7 +302,7 @@ namespace Game
 
         public void FilterDigitDown()
         {
-            if (this.FilterDigit == 1)
+            if (this.FilterDigit <= 1)
                 this.SetFilterDigit(9);
             else
                 this.SetFilterDigit(this.FilterDigit - 1);
