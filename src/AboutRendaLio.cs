@@ -199,7 +199,7 @@ namespace Game
         private Button _buttonCheck;
         private void ButtonCheck_Click(object sender, EventArgs e)
         {
-            string WebAddress = "https://www.puzzle-site.example/versioncheck_rendalio.php?vn=" + _version.Text;
+            string WebAddress = System.Configuration.ConfigurationManager.AppSettings["VersionCheckAddress"] + _version.Text;
             string CurrentVersion = string.Empty;
             string ReleaseDate = string.Empty;
             string Notes = string.Empty;

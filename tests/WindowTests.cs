@@ -1,4 +1,6 @@
+using System.Configuration;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using Game;
 using Xunit;
@@ -37,5 +39,18 @@ public class WindowTests
             window.Press(Keys.D4);
             Assert.Equal("2/61", window.Status(1));
         }
+    }
+
+    [Fact]
+    public void TheAboutDialogOpensAndItsVersionCheckAddressIsASetting()
+    {
+        using (var about = new AboutRendaLio())
+            Assert.NotNull(about.Icon);
+
+        Assembly program = typeof(Puzzle).Assembly;
+        Configuration config = ConfigurationManager.OpenExeConfiguration(program.Location);
+        Assert.Equal("https://www.puzzle-site.example/versioncheck_rendalio.php?vn=", config.AppSettings.Settings["VersionCheckAddress"].Value);
+        // The check sends and compares the plain version.
+        Assert.Equal("1.0.0", program.GetCustomAttribute<AssemblyInformationalVersionAttribute>().InformationalVersion);
     }
 }
