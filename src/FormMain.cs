@@ -39,9 +39,9 @@ namespace Game
             _menuHint = new ToolStripMenuItem();
             _menuView = new ToolStripMenuItem();
             _menuViewMarkers = new ToolStripMenuItem();
-            _panelLeds = new Panel();
             _menuHelp = new ToolStripMenuItem();
             _menuHelpAbout = new ToolStripMenuItem();
+            _panelLeds = new Panel();
             _statusStrip = new StatusStrip();
             _statusMode = new ToolStripStatusLabel();
             _statusCount = new ToolStripStatusLabel();
@@ -208,6 +208,7 @@ namespace Game
         }
 
         private Puzzle _puzzle;
+        private Led.Painter[] _leds = Enumerable.Range(0, 9).Select(i => new Led.Painter(i)).ToArray();
         private MenuStrip _menuStrip;
         private ToolStripMenuItem _menuFile;
         private ToolStripMenuItem _menuEdit;
@@ -217,10 +218,9 @@ namespace Game
         private ToolStripMenuItem _menuHint;
         private ToolStripMenuItem _menuView;
         private ToolStripMenuItem _menuViewMarkers;
-        private Panel _panelLeds;
-        private Led.Painter[] _leds = Enumerable.Range(0, 9).Select(i => new Led.Painter(i)).ToArray();
         private ToolStripMenuItem _menuHelp;
         private ToolStripMenuItem _menuHelpAbout;
+        private Panel _panelLeds;
         private StatusStrip _statusStrip;
         private ToolStripStatusLabel _statusMode;
         private ToolStripStatusLabel _statusCount;
@@ -436,7 +436,7 @@ namespace Game
             ShowBoard(string.Empty);
         }
 
-        // Restart leaves Setup mode: a puzzle in play is played again, unless its givens fill the board.
+        // Restart puts the puzzle in Setup mode: one in play is played again, unless its givens fill the board.
         private void MenuPuzzleRestart_Click(object sender, EventArgs e)
         {
             bool playing = _puzzle.Mode != Mode.Setup;
