@@ -19,7 +19,7 @@ namespace Game
             int digitsNeeded = 0;
             for (int i = 0; i < 9; i++)
             {
-                if (i >= dx2 && i <= dx3)
+                if (i >= dx2 && i <= dx3 && i != dx1)
                 {
                     this.DigitNeeded[i] = true;
                     digitsNeeded = checked(digitsNeeded + 1);

@@ -76,6 +76,14 @@ public class HintTests
     }
 
     [Fact]
+    public void GatewayCountsTheDigitOfTheTestedCellAsSupplied()
+    {
+        // Digit 1 in the first cell of an empty row 1: the other four cells still supply 2 to 4.
+        var gateway = new Gateway { House = new Puzzle().Rows[0] };
+        Assert.Equal(-1, gateway.GetUnplacable(0, 0, 3));
+    }
+
+    [Fact]
     public void HintOnASolvedBoardOrWithNoStepSaysSo()
     {
         var p = new Puzzle();
