@@ -982,6 +982,9 @@ namespace Game
             int cage = 0;
             for (int i = 4; i <= data.Length - 1; i++)
             {
+                // Once the last cell has its entry, what would start another one is past the board.
+                if (cellIndex == Puzzle.CellMax && (data[i] == 'M' || this.KillerMode && (data[i] == 'S' || data[i] == 'C') || data[i] >= '0' && data[i] <= '9' && !inMarks && !inSum && !inCage))
+                    break;
                 switch (data[i])
                 {
                     case 'G':
