@@ -247,11 +247,14 @@ namespace Game
                 if (Response is object)
                     Response.Close();
             }
+            // A reply that reads as a version is compared part by part, a missing part counting as 0.
+            Func<string, string> fourParts = v => string.Join(".", (v + ".0.0.0").Split('.'), 0, 4);
             if (CurrentVersion.Length == 0)
             {
                 System.Windows.Forms.MessageBox.Show("Unable to obtain release information. Check your internet connection.", "Check Latest Version", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning);
             }
-            else if (CurrentVersion == _version.Text)
+            else if (CurrentVersion == _version.Text || Version.TryParse(fourParts(CurrentVersion), out Version latest)
+                && Version.TryParse(fourParts(_version.Text), out Version installed) && latest <= installed)
             {
                 System.Windows.Forms.MessageBox.Show("Your Version of RendaLio is up to date", "Check Latest Version", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
             }

@@ -61,11 +61,16 @@ Public Class FormAbout
                 objResp.Close()
             End If
         End Try
+        ' A reply that reads as a version is compared part by part, a missing part counting as 0.
+        Dim FourParts = Function(v As String) String.Join(".", (v & ".0.0.0").Split("."c), 0, 4)
+        Dim verLatest As System.Version = Nothing
+        Dim verHere As System.Version = Nothing
         ' An empty version means the reply had no CurrentVersion line, since request errors
         ' already returned.
         If strVersion.Length = 0 Then
             MsgBox("Unable to obtain release information. Check your internet connection.", MsgBoxStyle.Exclamation, "Check Latest Version")
-        ElseIf (strVersion = Version.Text) Then
+        ElseIf (strVersion = Version.Text) OrElse (System.Version.TryParse(FourParts(strVersion), verLatest) AndAlso _
+                System.Version.TryParse(FourParts(Version.Text), verHere) AndAlso verLatest <= verHere) Then
             MsgBox("Your Version of RendaLio is up to date", MsgBoxStyle.Information, "Check Latest Version")
         Else
             MsgBox("A more recent version " & strVersion & " is available for download since " & _
