@@ -6,8 +6,8 @@ namespace Game
     public class BitMask : System.Collections.IEnumerable
     {
         private static bool ClassInitialized = false;
-        private static long[] BitOn = new long[61];
-        private static long[] BitOff = new long[61];
+        private static long[] BitOn = new long[Puzzle.CellCount];
+        private static long[] BitOff = new long[Puzzle.CellCount];
         private static long MaxValue = 0L;
         private long Bits;
 
@@ -170,7 +170,7 @@ namespace Game
                         }
                         checked { i += 1; }
                     }
-                    while (i <= 60);
+                    while (i <= Puzzle.CellMax);
                 }
                 return count;
             }
@@ -185,14 +185,14 @@ namespace Game
                 checked { MaxValue += 1L << i; }
                 checked { i += 1; }
             }
-            while (i <= 60);
+            while (i <= Puzzle.CellMax);
             i = 0;
             do
             {
                 BitOff[i] = MaxValue - BitOn[i];
                 checked { i += 1; }
             }
-            while (i <= 60);
+            while (i <= Puzzle.CellMax);
             BitMask.ClassInitialized = true;
         }
 
@@ -260,7 +260,7 @@ namespace Game
         {
             private static bool ClassInitialized = false;
 
-            private static long[] BitOn = new long[61];
+            private static long[] BitOn = new long[Puzzle.CellCount];
             private long Value;
             private int Index;
 
@@ -280,7 +280,7 @@ namespace Game
                     BitOn[i] = 1L << i;
                     checked { i += 1; }
                 }
-                while (i <= 60);
+                while (i <= Puzzle.CellMax);
                 BitMask.Enumerator.ClassInitialized = true;
             }
 
@@ -297,7 +297,7 @@ namespace Game
             public bool MoveNext()
             {
                 checked { Index += 1; }
-                while (Index < 61)
+                while (Index < Puzzle.CellCount)
                 {
                     if ((Value & BitOn[Index]) > 0L)
                     {

@@ -210,7 +210,7 @@ namespace Game
                 CellLeft = RowMbr.House.Members[checked(RowMbr.House.Size - 1)].Cell;
                 if (RowMbr.House.Index == 0)
                 {
-                    CellPrevious = Puzzle.Cells[60];
+                    CellPrevious = Puzzle.Cells[Puzzle.CellMax];
                 }
                 else
                 {

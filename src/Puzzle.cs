@@ -80,9 +80,9 @@ namespace Game
             this.Dess = new House[9];
             this.Houses = new House[27];
             this.DigitMask = new BitMask[9];
-            this.Cells = new Cell[61];
-            this.Constraints = new Constraint[305];
-            this.Candidates = new Candidate[549];
+            this.Cells = new Cell[Puzzle.CellCount];
+            this.Constraints = new Constraint[Puzzle.ConstraintCount];
+            this.Candidates = new Candidate[Puzzle.CandidateCount];
             this.Root = new Constraint(this);
             this.Constraints[0] = Root;
             this.Random = new Random();

@@ -42,14 +42,14 @@ public class Symmetry
 
     private void InitNone(Puzzle p)
     {
-        Max = 60;
+        Max = Puzzle.CellMax;
         Sets = new SymmetrySet[checked(Max + 1)];
         int i = 0;
         do
         {
             Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i] });
             i = checked(i + 1);
-        } while (!(i > 60));
+        } while (!(i > Puzzle.CellMax));
     }
 
     private void InitR180(Puzzle p)
@@ -59,7 +59,7 @@ public class Symmetry
         int i = 0;
         do
         {
-            Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i], p.Cells[60 - i] });
+            Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i], p.Cells[Puzzle.CellMax - i] });
             i = checked(i + 1);
         } while (!(i > 29));
         Sets[30] = new SymmetrySet(new Cell[] { p.Cells[30] });
