@@ -6,7 +6,7 @@ using SystemBrushes = System.Drawing.SystemBrushes;
 public class Painter
 {
     private static bool Initialized = false;
-    private static System.Drawing.Font Font1;
+    private static System.Drawing.Font Font;
     private static System.Drawing.Brush[] BrushShade1 = new System.Drawing.Brush[6];
     private static System.Drawing.Brush[] BrushShade2 = new System.Drawing.Brush[6];
     private static System.Drawing.Brush[] BrushShade3 = new System.Drawing.Brush[6];
@@ -14,18 +14,18 @@ public class Painter
     private static System.Drawing.Pen[] PenBorder = new System.Drawing.Pen[6];
     private int Index;
     private string Caption;
-    private Rectangle Rect1;
-    private Rectangle Rect2;
-    private Rectangle Rect3;
-    private Rectangle Rect4;
-    private Rectangle Rect5;
+    private Rectangle Bounds;
+    private Rectangle Lamp;
+    private Rectangle LampLight;
+    private Rectangle LampShade;
+    private Rectangle CaptionBack;
     private int X;
     private int Y;
 
     private static void Initialize()
     {
         Initialized = true;
-        Font1 = new System.Drawing.Font("Courier New", 10f);
+        Font = new System.Drawing.Font("Courier New", 10f);
         BrushShade1[5] = SystemBrushes.ControlDark;
         BrushShade2[5] = SystemBrushes.Control;
         BrushShade3[5] = SystemBrushes.Control;
@@ -67,47 +67,27 @@ public class Painter
 
         Index = index;
         Caption = checked(index + 1).ToString();
-        Painter h = this;
-        Rectangle rect = new Rectangle(checked(Index * 19), 0, 16, 20);
-        Rectangle rect2, rect3 = rect;
-        h.Rect1 = rect;
-        rect2 = rect3;
-        Painter painter = this;
-        Rectangle rect4 = new Rectangle(Rect1.X, Rect1.Y, 16, 6);
-        rect3 = rect4;
-        painter.Rect2 = rect4;
-        rect2 = rect3;
-        Painter painter2 = this;
-        Rectangle rect5 = checked(new Rectangle(Rect1.X + 1, Rect1.Y + 1, 14, 4));
-        rect3 = rect5;
-        painter2.Rect3 = rect5;
-        rect2 = rect3;
-        Painter painter3 = this;
-        Rectangle rect6 = checked(new Rectangle(Rect1.X + 2, Rect1.Y + 2, 13, 3));
-        rect3 = rect6;
-        painter3.Rect4 = rect6;
-        rect2 = rect3;
-        Painter painter4 = this;
-        Rectangle rect7 = checked(new Rectangle(Rect1.X + 1, Rect1.Y + 9, 16, 15));
-        rect3 = rect7;
-        painter4.Rect5 = rect7;
-        rect2 = rect3;
-        X = checked(Rect1.X + 3);
-        Y = checked(Rect1.Y + 8);
+        Bounds = new Rectangle(checked(Index * 19), 0, 16, 20);
+        Lamp = new Rectangle(Bounds.X, Bounds.Y, 16, 6);
+        LampLight = checked(new Rectangle(Bounds.X + 1, Bounds.Y + 1, 14, 4));
+        LampShade = checked(new Rectangle(Bounds.X + 2, Bounds.Y + 2, 13, 3));
+        CaptionBack = checked(new Rectangle(Bounds.X + 1, Bounds.Y + 9, 16, 15));
+        X = checked(Bounds.X + 3);
+        Y = checked(Bounds.Y + 8);
     }
 
     public void Paint(System.Drawing.Graphics g, Color color)
     {
-        g.FillRectangle(BrushShade2[(int)color], Rect2);
-        g.FillRectangle(BrushShade4[(int)color], Rect3);
-        g.FillRectangle(BrushShade3[(int)color], Rect4);
-        g.DrawRectangle(PenBorder[(int)color], Rect2);
-        g.FillRectangle(SystemBrushes.Control, Rect5);
+        g.FillRectangle(BrushShade2[(int)color], Lamp);
+        g.FillRectangle(BrushShade4[(int)color], LampLight);
+        g.FillRectangle(BrushShade3[(int)color], LampShade);
+        g.DrawRectangle(PenBorder[(int)color], Lamp);
+        g.FillRectangle(SystemBrushes.Control, CaptionBack);
         if (color == Color.Disabled)
         {
-            g.DrawString(Caption, Font1, SystemBrushes.ControlDark, (float)X, (float)Y);
+            g.DrawString(Caption, Font, SystemBrushes.ControlDark, X, Y);
         }
         else
-            g.DrawString(Caption, Font1, SystemBrushes.ControlText, (float)X, (float)Y);
+            g.DrawString(Caption, Font, SystemBrushes.ControlText, X, Y);
     }
 }
