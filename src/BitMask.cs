@@ -23,7 +23,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 4);
                 ss += "):(";
@@ -34,7 +34,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 10);
                 ss += "):(";
@@ -45,7 +45,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 17);
                 ss += "):(";
@@ -56,7 +56,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 25);
                 ss += "):(";
@@ -67,7 +67,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 34);
                 ss += "):(";
@@ -78,7 +78,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 42);
                 ss += "):(";
@@ -89,7 +89,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 49);
                 ss += "):(";
@@ -100,7 +100,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 55);
                 ss += "):(";
@@ -111,7 +111,7 @@ namespace Game
                         ss += "+";
                     else
                         ss += "-";
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= 60);
                 ss += ")";
@@ -166,9 +166,9 @@ namespace Game
                     {
                         if ((Bits & BitOn[i]) > 0L)
                         {
-                            checked { count += 1; }
+                            count++;
                         }
-                        checked { i += 1; }
+                        i++;
                     }
                     while (i <= Puzzle.CellMax);
                 }
@@ -182,15 +182,15 @@ namespace Game
             do
             {
                 BitOn[i] = 1L << i;
-                checked { MaxValue += 1L << i; }
-                checked { i += 1; }
+                MaxValue += 1L << i;
+                i++;
             }
             while (i <= Puzzle.CellMax);
             i = 0;
             do
             {
                 BitOff[i] = MaxValue - BitOn[i];
-                checked { i += 1; }
+                i++;
             }
             while (i <= Puzzle.CellMax);
             BitMask.ClassInitialized = true;
@@ -278,7 +278,7 @@ namespace Game
                 do
                 {
                     BitOn[i] = 1L << i;
-                    checked { i += 1; }
+                    i++;
                 }
                 while (i <= Puzzle.CellMax);
                 BitMask.Enumerator.ClassInitialized = true;
@@ -296,14 +296,14 @@ namespace Game
 
             public bool MoveNext()
             {
-                checked { Index += 1; }
+                Index++;
                 while (Index < Puzzle.CellCount)
                 {
                     if ((Value & BitOn[Index]) > 0L)
                     {
                         return true;
                     }
-                    checked { Index += 1; }
+                    Index++;
                 }
                 return false;
             }

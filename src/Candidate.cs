@@ -51,7 +51,7 @@ namespace Game
             Puzzle = c.Puzzle;
             Digit = d;
             DigitIndex = d - 1;
-            Index = checked(c.Index * 9 + d);
+            Index = c.Index * 9 + d;
 
             // set it on the row, asc and des units
             RowUnit = c.RowMbr.House.Units[d - 1];
@@ -89,19 +89,19 @@ namespace Game
                 case 4:
                 case 7:
                     {
-                        X = checked(Cell.X + 7);
+                        X = Cell.X + 7;
                         break;
                     }
                 case 2:
                 case 5:
                 case 8:
                     {
-                        X = checked(Cell.X + Game.Puzzle.CellHalfWidth - 5);
+                        X = Cell.X + Game.Puzzle.CellHalfWidth - 5;
                         break;
                     }
                 default:
                     {
-                        X = checked(Cell.X + Game.Puzzle.CellWidth - 17);
+                        X = Cell.X + Game.Puzzle.CellWidth - 17;
                         break;
                     }
             }
@@ -112,19 +112,19 @@ namespace Game
                 case 2:
                 case 3:
                     {
-                        Y = checked(Cell.Y + Game.Puzzle.CellTipHeight - 3);
+                        Y = Cell.Y + Game.Puzzle.CellTipHeight - 3;
                         break;
                     }
                 case 4:
                 case 5:
                 case 6:
                     {
-                        Y = checked(Cell.Y + Game.Puzzle.CellTipHeight + Game.Puzzle.CellSide / 2 - 6);
+                        Y = Cell.Y + Game.Puzzle.CellTipHeight + Game.Puzzle.CellSide / 2 - 6;
                         break;
                     }
                 default:
                     {
-                        Y = checked(Cell.Y + Game.Puzzle.CellHeight - 10);
+                        Y = Cell.Y + Game.Puzzle.CellHeight - 10;
                         break;
                     }
             }
@@ -196,14 +196,14 @@ namespace Game
             {
                 Available = true;
                 Puzzle.DigitMask[DigitIndex][Cell.Index] = true;
-                checked { Cell.CandidatesLeft += 1; }
+                Cell.CandidatesLeft++;
                 if (Puzzle.ShowMarkers | Digit == Puzzle.FilterDigit)
                 {
                     Cell.Changed = true;
                 }
-                checked { RowUnit.CandidatesLeft += 1; }
-                checked { AscUnit.CandidatesLeft += 1; }
-                checked { DesUnit.CandidatesLeft += 1; }
+                RowUnit.CandidatesLeft++;
+                AscUnit.CandidatesLeft++;
+                DesUnit.CandidatesLeft++;
             }
         }
 
@@ -213,14 +213,14 @@ namespace Game
             {
                 Available = false;
                 Puzzle.DigitMask[DigitIndex][Cell.Index] = false;
-                checked { Cell.CandidatesLeft -= 1; }
+                Cell.CandidatesLeft--;
                 if (Puzzle.ShowMarkers | Digit == Puzzle.FilterDigit)
                 {
                     Cell.Changed = true;
                 }
-                checked { RowUnit.CandidatesLeft -= 1; }
-                checked { AscUnit.CandidatesLeft -= 1; }
-                checked { DesUnit.CandidatesLeft -= 1; }
+                RowUnit.CandidatesLeft--;
+                AscUnit.CandidatesLeft--;
+                DesUnit.CandidatesLeft--;
             }
         }
     }

@@ -77,10 +77,10 @@ namespace Game
                     {
                         if (Candidates[num].Available)
                         {
-                            candidateString += checked(num + 1).ToString();
+                            candidateString += (num + 1).ToString();
                         }
 
-                        num = checked(num + 1);
+                        num++;
                         if (num > 8)
                         {
                             break;
@@ -114,46 +114,46 @@ namespace Game
             RowMbr = new HouseMember(this, r, rx);
             AscMbr = new HouseMember(this, a, ax);
             DesMbr = new HouseMember(this, d, dx);
-            Y = checked(25 + r.Index * Puzzle.CellHeight);
-            X = checked(4 + (a.Index * 2 - r.Index + 4) * Puzzle.CellHalfWidth);
-            DigX = checked(X + 12);
-            DigY = checked(Y + 14);
-            Outline[0] = new Point(checked(X + Puzzle.CellHalfWidth), Y);
-            Outline[1] = checked(new Point(X + Puzzle.CellWidth, Y + Puzzle.CellTipHeight));
-            Outline[2] = checked(new Point(X + Puzzle.CellWidth, Y + Puzzle.CellHeight));
-            Outline[3] = checked(new Point(X + Puzzle.CellHalfWidth, Y + Puzzle.CellFullHeight));
-            Outline[4] = new Point(X, checked(Y + Puzzle.CellHeight));
-            Outline[5] = new Point(X, checked(Y + Puzzle.CellTipHeight));
-            InLine[0] = new Point(Outline[0].X, checked(Outline[0].Y + 1));
-            InLine[1] = checked(new Point(Outline[1].X - 1, Outline[1].Y + 1));
-            InLine[2] = checked(new Point(Outline[2].X - 1, Outline[2].Y - 1));
-            InLine[3] = new Point(Outline[3].X, checked(Outline[3].Y - 1));
-            InLine[4] = checked(new Point(Outline[4].X + 1, Outline[4].Y - 1));
-            InLine[5] = checked(new Point(Outline[5].X + 1, Outline[5].Y + 1));
-            RowLineA[0] = new Point(checked(InLine[1].X - 1), InLine[1].Y);
-            RowLineA[1] = new Point(checked(InLine[2].X - 1), InLine[2].Y);
-            RowLineA[2] = checked(new Point(Outline[3].X + 2, Y + Puzzle.CellFullHeight / 2));
-            RowLineB[0] = new Point(checked(InLine[4].X + 1), InLine[4].Y);
-            RowLineB[1] = new Point(checked(InLine[5].X + 1), InLine[5].Y);
-            RowLineB[2] = checked(new Point(Outline[3].X - 2, Y + Puzzle.CellFullHeight / 2));
-            AscLineA[0] = new Point(InLine[0].X, checked(InLine[0].Y + 1));
-            AscLineA[1] = new Point(checked(InLine[1].X - 1), InLine[1].Y);
-            AscLineA[2] = checked(new Point(Outline[3].X + 1, Y + Puzzle.CellFullHeight / 2 - 1));
-            AscLineB[0] = new Point(InLine[3].X, checked(InLine[3].Y - 1));
-            AscLineB[1] = new Point(checked(InLine[4].X + 1), InLine[4].Y);
-            AscLineB[2] = checked(new Point(Outline[3].X - 1, Y + Puzzle.CellFullHeight / 2 + 1));
-            DesLineA[0] = new Point(InLine[0].X, checked(InLine[0].Y + 1));
-            DesLineA[1] = new Point(checked(InLine[5].X + 1), InLine[5].Y);
-            DesLineA[2] = checked(new Point(Outline[3].X - 1, Y + Puzzle.CellFullHeight / 2 - 1));
-            DesLineB[0] = new Point(checked(InLine[2].X - 1), InLine[2].Y);
-            DesLineB[1] = new Point(InLine[3].X, checked(InLine[3].Y - 1));
-            DesLineB[2] = checked(new Point(Outline[3].X + 1, Y + Puzzle.CellFullHeight / 2 + 1));
-            SelLine[0] = new Point(InLine[0].X, checked(InLine[0].Y + 1));
-            SelLine[1] = new Point(checked(InLine[1].X - 1), InLine[1].Y);
-            SelLine[2] = new Point(checked(InLine[2].X - 1), InLine[2].Y);
-            SelLine[3] = new Point(InLine[3].X, checked(InLine[3].Y - 1));
-            SelLine[4] = new Point(checked(InLine[4].X + 1), InLine[4].Y);
-            SelLine[5] = new Point(checked(InLine[5].X + 1), InLine[5].Y);
+            Y = 25 + r.Index * Puzzle.CellHeight;
+            X = 4 + (a.Index * 2 - r.Index + 4) * Puzzle.CellHalfWidth;
+            DigX = X + 12;
+            DigY = Y + 14;
+            Outline[0] = new Point(X + Puzzle.CellHalfWidth, Y);
+            Outline[1] = new Point(X + Puzzle.CellWidth, Y + Puzzle.CellTipHeight);
+            Outline[2] = new Point(X + Puzzle.CellWidth, Y + Puzzle.CellHeight);
+            Outline[3] = new Point(X + Puzzle.CellHalfWidth, Y + Puzzle.CellFullHeight);
+            Outline[4] = new Point(X, Y + Puzzle.CellHeight);
+            Outline[5] = new Point(X, Y + Puzzle.CellTipHeight);
+            InLine[0] = new Point(Outline[0].X, Outline[0].Y + 1);
+            InLine[1] = new Point(Outline[1].X - 1, Outline[1].Y + 1);
+            InLine[2] = new Point(Outline[2].X - 1, Outline[2].Y - 1);
+            InLine[3] = new Point(Outline[3].X, Outline[3].Y - 1);
+            InLine[4] = new Point(Outline[4].X + 1, Outline[4].Y - 1);
+            InLine[5] = new Point(Outline[5].X + 1, Outline[5].Y + 1);
+            RowLineA[0] = new Point(InLine[1].X - 1, InLine[1].Y);
+            RowLineA[1] = new Point(InLine[2].X - 1, InLine[2].Y);
+            RowLineA[2] = new Point(Outline[3].X + 2, Y + Puzzle.CellFullHeight / 2);
+            RowLineB[0] = new Point(InLine[4].X + 1, InLine[4].Y);
+            RowLineB[1] = new Point(InLine[5].X + 1, InLine[5].Y);
+            RowLineB[2] = new Point(Outline[3].X - 2, Y + Puzzle.CellFullHeight / 2);
+            AscLineA[0] = new Point(InLine[0].X, InLine[0].Y + 1);
+            AscLineA[1] = new Point(InLine[1].X - 1, InLine[1].Y);
+            AscLineA[2] = new Point(Outline[3].X + 1, Y + Puzzle.CellFullHeight / 2 - 1);
+            AscLineB[0] = new Point(InLine[3].X, InLine[3].Y - 1);
+            AscLineB[1] = new Point(InLine[4].X + 1, InLine[4].Y);
+            AscLineB[2] = new Point(Outline[3].X - 1, Y + Puzzle.CellFullHeight / 2 + 1);
+            DesLineA[0] = new Point(InLine[0].X, InLine[0].Y + 1);
+            DesLineA[1] = new Point(InLine[5].X + 1, InLine[5].Y);
+            DesLineA[2] = new Point(Outline[3].X - 1, Y + Puzzle.CellFullHeight / 2 - 1);
+            DesLineB[0] = new Point(InLine[2].X - 1, InLine[2].Y);
+            DesLineB[1] = new Point(InLine[3].X, InLine[3].Y - 1);
+            DesLineB[2] = new Point(Outline[3].X + 1, Y + Puzzle.CellFullHeight / 2 + 1);
+            SelLine[0] = new Point(InLine[0].X, InLine[0].Y + 1);
+            SelLine[1] = new Point(InLine[1].X - 1, InLine[1].Y);
+            SelLine[2] = new Point(InLine[2].X - 1, InLine[2].Y);
+            SelLine[3] = new Point(InLine[3].X, InLine[3].Y - 1);
+            SelLine[4] = new Point(InLine[4].X + 1, InLine[4].Y);
+            SelLine[5] = new Point(InLine[5].X + 1, InLine[5].Y);
             SidePen[5] = SidePen0;
             SidePen[4] = SidePen1;
             SidePen[0] = SidePen2;
@@ -175,8 +175,8 @@ namespace Game
             int num = 0;
             do
             {
-                Candidates[num] = new Candidate(this, checked(num + 1));
-                num = checked(num + 1);
+                Candidates[num] = new Candidate(this, num + 1);
+                num++;
             }
             while (num <= 8);
         }
@@ -196,7 +196,7 @@ namespace Game
             do
             {
                 Candidates[num].Reset();
-                num = checked(num + 1);
+                num++;
             }
             while (num <= 8);
         }
@@ -207,23 +207,23 @@ namespace Game
             PeerMask[Index] = false;
             if (RowMbr.Index == 0)
             {
-                CellLeft = RowMbr.House.Members[checked(RowMbr.House.Size - 1)].Cell;
+                CellLeft = RowMbr.House.Members[RowMbr.House.Size - 1].Cell;
                 if (RowMbr.House.Index == 0)
                 {
                     CellPrevious = Puzzle.Cells[Puzzle.CellMax];
                 }
                 else
                 {
-                    CellPrevious = checked(Puzzle.Rows[RowMbr.House.Index - 1].Members[Puzzle.Rows[RowMbr.House.Index - 1].Size - 1]).Cell;
+                    CellPrevious = Puzzle.Rows[RowMbr.House.Index - 1].Members[Puzzle.Rows[RowMbr.House.Index - 1].Size - 1].Cell;
                 }
             }
             else
             {
-                CellLeft = RowMbr.House.Members[checked(RowMbr.Index - 1)].Cell;
-                CellPrevious = RowMbr.House.Members[checked(RowMbr.Index - 1)].Cell;
+                CellLeft = RowMbr.House.Members[RowMbr.Index - 1].Cell;
+                CellPrevious = RowMbr.House.Members[RowMbr.Index - 1].Cell;
             }
 
-            if (RowMbr.Index == checked(RowMbr.House.Size - 1))
+            if (RowMbr.Index == RowMbr.House.Size - 1)
             {
                 CellRight = RowMbr.House.Members[0].Cell;
                 if (RowMbr.House.Index == 8)
@@ -232,18 +232,18 @@ namespace Game
                 }
                 else
                 {
-                    CellNext = Puzzle.Rows[checked(RowMbr.House.Index + 1)].Members[0].Cell;
+                    CellNext = Puzzle.Rows[RowMbr.House.Index + 1].Members[0].Cell;
                 }
             }
             else
             {
-                CellRight = RowMbr.House.Members[checked(RowMbr.Index + 1)].Cell;
-                CellNext = RowMbr.House.Members[checked(RowMbr.Index + 1)].Cell;
+                CellRight = RowMbr.House.Members[RowMbr.Index + 1].Cell;
+                CellNext = RowMbr.House.Members[RowMbr.Index + 1].Cell;
             }
 
             if (RowMbr.House.Index < 4)
             {
-                CellDown = Puzzle.Rows[checked(RowMbr.House.Index + 1)].Members[RowMbr.Index].Cell;
+                CellDown = Puzzle.Rows[RowMbr.House.Index + 1].Members[RowMbr.Index].Cell;
             }
             else if (RowMbr.House.Index == 8)
             {
@@ -251,28 +251,28 @@ namespace Game
             }
             else if (RowMbr.Index == 0)
             {
-                CellDown = Puzzle.Rows[checked(RowMbr.House.Index + 1)].Members[0].Cell;
+                CellDown = Puzzle.Rows[RowMbr.House.Index + 1].Members[0].Cell;
             }
             else
             {
-                CellDown = checked(Puzzle.Rows[RowMbr.House.Index + 1].Members[RowMbr.Index - 1]).Cell;
+                CellDown = Puzzle.Rows[RowMbr.House.Index + 1].Members[RowMbr.Index - 1].Cell;
             }
 
             if (RowMbr.House.Index > 4)
             {
-                CellUp = checked(Puzzle.Rows[RowMbr.House.Index - 1].Members[RowMbr.Index + 1]).Cell;
+                CellUp = Puzzle.Rows[RowMbr.House.Index - 1].Members[RowMbr.Index + 1].Cell;
             }
             else if (RowMbr.House.Index == 0)
             {
                 CellUp = Puzzle.Rows[8].Members[RowMbr.Index].Cell;
             }
-            else if (RowMbr.Index == checked(RowMbr.House.Size - 1))
+            else if (RowMbr.Index == RowMbr.House.Size - 1)
             {
-                CellUp = checked(Puzzle.Rows[RowMbr.House.Index - 1].Members[RowMbr.House.Size - 2]).Cell;
+                CellUp = Puzzle.Rows[RowMbr.House.Index - 1].Members[RowMbr.House.Size - 2].Cell;
             }
             else
             {
-                CellUp = Puzzle.Rows[checked(RowMbr.House.Index - 1)].Members[RowMbr.Index].Cell;
+                CellUp = Puzzle.Rows[RowMbr.House.Index - 1].Members[RowMbr.Index].Cell;
             }
         }
 
@@ -290,22 +290,22 @@ namespace Game
                 g.DrawLine(DonePen[4], InLine[4], InLine[5]);
                 g.DrawLine(DonePen[5], InLine[5], InLine[0]);
             }
-            else if (Puzzle.FilterDigit > 0 && Candidates[checked(Puzzle.FilterDigit - 1)].Available)
+            else if (Puzzle.FilterDigit > 0 && Candidates[Puzzle.FilterDigit - 1].Available)
             {
                 g.FillPolygon(FiltBrushR, InLine);
-                if (!Candidates[checked(Puzzle.FilterDigit - 1)].RowUnit.IsRequired)
+                if (!Candidates[Puzzle.FilterDigit - 1].RowUnit.IsRequired)
                 {
                     g.FillPolygon(FiltBrushO, RowLineA);
                     g.FillPolygon(FiltBrushO, RowLineB);
                 }
 
-                if (!Candidates[checked(Puzzle.FilterDigit - 1)].AscUnit.IsRequired)
+                if (!Candidates[Puzzle.FilterDigit - 1].AscUnit.IsRequired)
                 {
                     g.FillPolygon(FiltBrushO, AscLineA);
                     g.FillPolygon(FiltBrushO, AscLineB);
                 }
 
-                if (!Candidates[checked(Puzzle.FilterDigit - 1)].DesUnit.IsRequired)
+                if (!Candidates[Puzzle.FilterDigit - 1].DesUnit.IsRequired)
                 {
                     g.FillPolygon(FiltBrushO, DesLineA);
                     g.FillPolygon(FiltBrushO, DesLineB);
@@ -369,7 +369,7 @@ namespace Game
                     Candidates[num].Paint(g);
                 }
 
-                num = checked(num + 1);
+                num++;
             }
             while (num <= 8);
         }
@@ -381,26 +381,26 @@ namespace Game
                 return false;
             }
 
-            if (mx >= checked(X + Puzzle.CellWidth))
+            if (mx >= X + Puzzle.CellWidth)
             {
                 return false;
             }
 
-            if (my >= Y && my <= checked(Y + Puzzle.CellTipHeight - 1))
+            if (my >= Y && my <= Y + Puzzle.CellTipHeight - 1)
             {
-                int num = ((mx >= checked(X + Puzzle.CellHalfWidth)) ? checked(mx - (X + Puzzle.CellHalfWidth)) : checked(X + Puzzle.CellHalfWidth - mx));
-                return my >= checked(Y + num * Puzzle.CellTipHeight / Puzzle.CellHalfWidth);
+                int num = (mx >= X + Puzzle.CellHalfWidth) ? mx - (X + Puzzle.CellHalfWidth) : X + Puzzle.CellHalfWidth - mx;
+                return my >= Y + num * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
             }
 
-            if (my >= checked(Y + Puzzle.CellTipHeight) && my <= checked(Y + Puzzle.CellHeight))
+            if (my >= Y + Puzzle.CellTipHeight && my <= Y + Puzzle.CellHeight)
             {
                 return true;
             }
 
-            if (my >= checked(Y + Puzzle.CellHeight + 1) && my <= checked(Y + Puzzle.CellFullHeight))
+            if (my >= Y + Puzzle.CellHeight + 1 && my <= Y + Puzzle.CellFullHeight)
             {
-                int num2 = ((mx < checked(X + Puzzle.CellHalfWidth)) ? checked(mx - X) : checked(X + Puzzle.CellWidth - mx));
-                return my < checked(Y + Puzzle.CellHeight + num2 * Puzzle.CellTipHeight / Puzzle.CellHalfWidth);
+                int num2 = (mx < X + Puzzle.CellHalfWidth) ? mx - X : X + Puzzle.CellWidth - mx;
+                return my < Y + Puzzle.CellHeight + num2 * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
             }
 
             return false;
@@ -423,10 +423,10 @@ namespace Game
             {
                 if (Candidates[num].Available)
                 {
-                    return checked(num + 1);
+                    return num + 1;
                 }
 
-                num = checked(num + 1);
+                num++;
                 if (num > 8)
                 {
                     break;
@@ -449,21 +449,21 @@ namespace Game
             {
                 if (Candidates[num2].Available)
                 {
-                    num = checked(num + 1);
+                    num++;
                     if (num == ix)
                     {
                         break;
                     }
                 }
 
-                num2 = checked(num2 + 1);
+                num2++;
                 if (num2 > 8)
                 {
                     return 0;
                 }
             }
 
-            return checked(num2 + 1);
+            return num2 + 1;
         }
 
         public bool PlaceLastCandidate()
@@ -481,14 +481,14 @@ namespace Game
                     break;
                 }
 
-                num = checked(num + 1);
+                num++;
                 if (num > 8)
                 {
                     return false;
                 }
             }
 
-            SetDigit(checked(num + 1));
+            SetDigit(num + 1);
             return true;
         }
 
@@ -526,10 +526,10 @@ namespace Game
             {
                 if (num != d)
                 {
-                    Candidates[checked(num - 1)].Disable();
+                    Candidates[num - 1].Disable();
                 }
 
-                num = checked(num + 1);
+                num++;
             }
             while (num <= 9);
             HouseMember[] members = RowMbr.House.Members;
@@ -537,7 +537,7 @@ namespace Game
             {
                 if (housemember.Index != RowMbr.Index)
                 {
-                    housemember.Cell.Candidates[checked(d - 1)].Disable();
+                    housemember.Cell.Candidates[d - 1].Disable();
                 }
             }
 
@@ -546,7 +546,7 @@ namespace Game
             {
                 if (housemember2.Index != AscMbr.Index)
                 {
-                    housemember2.Cell.Candidates[checked(d - 1)].Disable();
+                    housemember2.Cell.Candidates[d - 1].Disable();
                 }
             }
 
@@ -555,7 +555,7 @@ namespace Game
             {
                 if (housemember3.Index != DesMbr.Index)
                 {
-                    housemember3.Cell.Candidates[checked(d - 1)].Disable();
+                    housemember3.Cell.Candidates[d - 1].Disable();
                 }
             }
         }
@@ -599,12 +599,12 @@ namespace Game
             Root = p.Constraints[0];
             p.Constraints[Root.Size] = this;
             Constraint root = Root;
-            root.Size = checked(root.Size + 1);
+            root.Size = root.Size + 1;
             Head = this;
             InitialSize = s;
             if (s > 0)
             {
-                Candidates = new Candidate[checked(s - 1 + 1)];
+                Candidates = new Candidate[s - 1 + 1];
             }
         }
 
@@ -624,7 +624,7 @@ namespace Game
                     Root.Previous = this;
                     Next = Root;
                     Constraint root = Root;
-                    root.Size = checked(root.Size + 1);
+                    root.Size = root.Size + 1;
                 }
                 else
                 {
@@ -650,7 +650,7 @@ namespace Game
                 Next.Previous = Previous;
                 Previous.Next = Next;
                 Constraint root = Root;
-                root.Size = checked(root.Size - 1);
+                root.Size = root.Size - 1;
                 for (Node down = Down; !down.IsHead; down = down.Down)
                 {
                     down.Peer1.Unlink();
@@ -675,18 +675,18 @@ namespace Game
                 Previous.Next = this;
                 IsCovered = false;
                 Constraint root = Root;
-                root.Size = checked(root.Size + 1);
+                root.Size = root.Size + 1;
             }
         }
 
         public void Increment()
         {
-            Size = checked(Size + 1);
+            Size++;
         }
 
         public void Decrement()
         {
-            Size = checked(Size - 1);
+            Size--;
         }
 
         protected void ResetConstraint()

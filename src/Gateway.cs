@@ -22,7 +22,7 @@ namespace Game
                 if (i >= dx2 && i <= dx3 && i != dx1)
                 {
                     this.DigitNeeded[i] = true;
-                    digitsNeeded = checked(digitsNeeded + 1);
+                    digitsNeeded++;
                 }
                 else
                 {
@@ -51,8 +51,8 @@ namespace Game
         }
         private void CheckDigits(int sp)
         {
-            int lim = checked(this.House.Size - 1);
-            for (int i = sp; i <= lim; i = checked(i + 1))
+            int lim = this.House.Size - 1;
+            for (int i = sp; i <= lim; i++)
             {
                 if (i != this.MemberIndex)
                 {
@@ -66,20 +66,20 @@ namespace Game
                                 this.DigitPlaced[cd.DigitIndex] = -1;
                                 if (this.DigitNeeded[cd.DigitIndex])
                                 {
-                                    this.MissingCount = checked(this.MissingCount - 1);
+                                    this.MissingCount--;
                                 }
                                 if (this.MissingCount == 0)
                                 {
                                     return;
                                 }
-                                this.CheckDigits(checked(i + 1));
+                                this.CheckDigits(i + 1);
                                 if (this.MissingCount == 0)
                                 {
                                     return;
                                 }
                                 if (this.DigitNeeded[cd.DigitIndex])
                                 {
-                                    this.MissingCount = checked(this.MissingCount + 1);
+                                    this.MissingCount++;
                                 }
                                 this.DigitPlaced[cd.DigitIndex] = 0;
                             }

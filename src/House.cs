@@ -55,13 +55,13 @@ namespace Game
             this.PlacementDisables = new int[9];
             this.Type = t;
             this.Index = n;
-            this.Number = checked(n + 1);
+            this.Number = n + 1;
             this.Puzzle = p;
             this.Size = s;
             this.Mask = new BitMask(false);
             this.NextSmaller = null;
             this.NextBigger = null;
-            this.Members = new HouseMember[checked(s - 1 + 1)];
+            this.Members = new HouseMember[s - 1 + 1];
             this.PlacementDisables[0] = -1;
             this.PlacementDisables[1] = -1;
             this.PlacementDisables[2] = -1;
@@ -120,9 +120,9 @@ namespace Game
                         break;
                     }
             }
-            for (int n1 = 0; n1 <= 8; n1 = checked(n1 + 1))
+            for (int n1 = 0; n1 <= 8; n1++)
             {
-                this.Units[n1] = new Unit(this, checked(n1 + 1), s, p);
+                this.Units[n1] = new Unit(this, n1 + 1, s, p);
             }
         }
         public void Reset()
@@ -131,28 +131,28 @@ namespace Game
             this.RqHi = this.RangeHiReset;
             this.OptLo = 0;
             this.OptHi = 8;
-            for (int n = 0; n <= 8; n = checked(n + 1))
+            for (int n = 0; n <= 8; n++)
             {
                 this.Units[n].Reset();
             }
         }
         public void Cover(int d, int id)
         {
-            if (!this.Units[checked(d - 1)].IsMandatory)
+            if (!this.Units[d - 1].IsMandatory)
             {
-                if (this.PlacementDisables[checked(d - 1)] >= 5)
+                if (this.PlacementDisables[d - 1] >= 5)
                 {
-                    for (int n = this.PlacementDisables[checked(d - 1)]; n <= 8; n = checked(n + 1))
+                    for (int n = this.PlacementDisables[d - 1]; n <= 8; n++)
                     {
                         this.Units[n].DisableDLX(id);
                     }
                 }
                 else
                 {
-                    if (this.PlacementDisables[checked(d - 1)] >= 0)
+                    if (this.PlacementDisables[d - 1] >= 0)
                     {
-                        int lim = this.PlacementDisables[checked(d - 1)];
-                        for (int n = 0; n <= lim; n = checked(n + 1))
+                        int lim = this.PlacementDisables[d - 1];
+                        for (int n = 0; n <= lim; n++)
                         {
                             this.Units[n].DisableDLX(id);
                         }
@@ -162,22 +162,22 @@ namespace Game
         }
         public void Uncover(int d, int id)
         {
-            if (!this.Units[checked(d - 1)].IsMandatory)
+            if (!this.Units[d - 1].IsMandatory)
             {
-                if (this.PlacementDisables[checked(d - 1)] >= 5)
+                if (this.PlacementDisables[d - 1] >= 5)
                 {
-                    int lo = this.PlacementDisables[checked(d - 1)];
+                    int lo = this.PlacementDisables[d - 1];
                     int hi = 8;
-                    for (int n = hi; n >= lo; n = checked(n - 1))
+                    for (int n = hi; n >= lo; n--)
                     {
                         this.Units[n].EnableDLX(id);
                     }
                 }
                 else
                 {
-                    if (this.PlacementDisables[checked(d - 1)] >= 0)
+                    if (this.PlacementDisables[d - 1] >= 0)
                     {
-                        for (int n = this.PlacementDisables[checked(d - 1)]; n >= 0; n = checked(n - 1))
+                        for (int n = this.PlacementDisables[d - 1]; n >= 0; n--)
                         {
                             this.Units[n].EnableDLX(id);
                         }
@@ -187,7 +187,7 @@ namespace Game
         }
         public void SetRequired(int d, bool place)
         {
-            int mData = checked(d - 1);
+            int mData = d - 1;
             if (place)
             {
                 this.Units[mData].Placed = true;
@@ -205,13 +205,13 @@ namespace Game
             {
                 if (dis > 4)
                 {
-                    int opt = checked(dis - 1);
+                    int opt = dis - 1;
                     if (opt < this.OptHi)
                     {
                         this.OptHi = opt;
                         if (this.Puzzle.AutoRangeCheck)
                         {
-                            for (int i = dis; i <= 8; i = checked(i + 1))
+                            for (int i = dis; i <= 8; i++)
                             {
                                 this.Units[i].Disable();
                             }
@@ -220,13 +220,13 @@ namespace Game
                 }
                 else
                 {
-                    int opt = checked(dis + 1);
+                    int opt = dis + 1;
                     if (opt > this.OptLo)
                     {
                         this.OptLo = opt;
                         if (this.Puzzle.AutoRangeCheck)
                         {
-                            for (int i = 0; i <= dis; i = checked(i + 1))
+                            for (int i = 0; i <= dis; i++)
                             {
                                 this.Units[i].Disable();
                             }

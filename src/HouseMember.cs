@@ -11,7 +11,7 @@ namespace Game
             this.House = hs;
             this.Cell = ce;
             this.Index = ix;
-            this.Text = checked(ix + 1).ToString();
+            this.Text = (ix + 1).ToString();
             this.House.Members[ix] = this;
             this.House.Mask[ce.Index] = true;
         }

@@ -21,9 +21,9 @@ namespace Game
         public static string Substitute(string s, params object[] parms)
         {
             int top = parms.GetLength(0);
-            for (int n = 1; n <= top; n = checked(n + 1))
+            for (int n = 1; n <= top; n++)
             {
-                s = s.Replace("{" + n + "}", parms[checked(n - 1)].ToString());
+                s = s.Replace("{" + n + "}", parms[n - 1].ToString());
             }
             return s;
         }

@@ -43,24 +43,24 @@ public class Symmetry
     private void InitNone(Puzzle p)
     {
         Max = Puzzle.CellMax;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         do
         {
             Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i] });
-            i = checked(i + 1);
+            i++;
         } while (!(i > Puzzle.CellMax));
     }
 
     private void InitR180(Puzzle p)
     {
         Max = 30;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         do
         {
             Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i], p.Cells[Puzzle.CellMax - i] });
-            i = checked(i + 1);
+            i++;
         } while (!(i > 29));
         Sets[30] = new SymmetrySet(new Cell[] { p.Cells[30] });
     }
@@ -68,7 +68,7 @@ public class Symmetry
     private void InitR120(Puzzle p)
     {
         Max = 20;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         Sets[0] = new SymmetrySet(new Cell[] { p.Cells[0], p.Cells[34], p.Cells[56] });
         Sets[1] = new SymmetrySet(new Cell[] { p.Cells[1], p.Cells[42], p.Cells[50] });
         Sets[2] = new SymmetrySet(new Cell[] { p.Cells[2], p.Cells[49], p.Cells[43] });
@@ -95,7 +95,7 @@ public class Symmetry
     private void InitR060(Puzzle p)
     {
         Max = 10;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         Sets[0] = new SymmetrySet(new Cell[] { p.Cells[0], p.Cells[4], p.Cells[34], p.Cells[60], p.Cells[56], p.Cells[26] });
         Sets[1] = new SymmetrySet(new Cell[] { p.Cells[1], p.Cells[10], p.Cells[42], p.Cells[59], p.Cells[50], p.Cells[18] });
         Sets[2] = new SymmetrySet(new Cell[] { p.Cells[2], p.Cells[17], p.Cells[49], p.Cells[58], p.Cells[43], p.Cells[11] });
@@ -112,19 +112,19 @@ public class Symmetry
     private void InitMRow(Puzzle p)
     {
         Max = 34;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         int num = 0;
         do
         {
-            int num2 = checked(p.Rows[num].Size - 1);
-            for (int j = 0; j <= num2; j = checked(j + 1))
+            int num2 = p.Rows[num].Size - 1;
+            for (int j = 0; j <= num2; j++)
             {
                 if (num < 4)
                 {
                     Sets[i] = new SymmetrySet(new Cell[]
                     {
-                        p.Rows[num].Members[j].Cell, p.Rows[checked(8 - num)].Members[j].Cell
+                        p.Rows[num].Members[j].Cell, p.Rows[8 - num].Members[j].Cell
                     });
                 }
                 else
@@ -132,29 +132,29 @@ public class Symmetry
                     Sets[i] = new SymmetrySet(new Cell[] { p.Rows[num].Members[j].Cell });
                 }
 
-                i = checked(i + 1);
+                i++;
             }
 
-            num = checked(num + 1);
+            num++;
         } while (!(num > 4));
     }
 
     private void InitMAsc(Puzzle p)
     {
         Max = 34;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         int num = 0;
         do
         {
-            int num2 = checked(p.Ascs[num].Size - 1);
-            for (int j = 0; j <= num2; j = checked(j + 1))
+            int num2 = p.Ascs[num].Size - 1;
+            for (int j = 0; j <= num2; j++)
             {
                 if (num < 4)
                 {
                     Sets[i] = new SymmetrySet(new Cell[]
                     {
-                        p.Ascs[num].Members[j].Cell, p.Ascs[checked(8 - num)].Members[j].Cell
+                        p.Ascs[num].Members[j].Cell, p.Ascs[8 - num].Members[j].Cell
                     });
                 }
                 else
@@ -162,29 +162,29 @@ public class Symmetry
                     Sets[i] = new SymmetrySet(new Cell[] { p.Ascs[num].Members[j].Cell });
                 }
 
-                i = checked(i + 1);
+                i++;
             }
 
-            num = checked(num + 1);
+            num++;
         } while (!(num > 4));
     }
 
     private void InitMDes(Puzzle p)
     {
         Max = 34;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         int num = 0;
         do
         {
-            int num2 = checked(p.Dess[num].Size - 1);
-            for (int j = 0; j <= num2; j = checked(j + 1))
+            int num2 = p.Dess[num].Size - 1;
+            for (int j = 0; j <= num2; j++)
             {
                 if (num < 4)
                 {
                     Sets[i] = new SymmetrySet(new Cell[]
                     {
-                        p.Dess[num].Members[j].Cell, p.Dess[checked(8 - num)].Members[j].Cell
+                        p.Dess[num].Members[j].Cell, p.Dess[8 - num].Members[j].Cell
                     });
                 }
                 else
@@ -192,26 +192,26 @@ public class Symmetry
                     Sets[i] = new SymmetrySet(new Cell[] { p.Dess[num].Members[j].Cell });
                 }
 
-                i = checked(i + 1);
+                i++;
             }
 
-            num = checked(num + 1);
+            num++;
         } while (!(num > 4));
     }
 
     private void InitMVer(Puzzle p)
     {
         Max = 32;
-        Sets = new SymmetrySet[checked(Max + 1)];
+        Sets = new SymmetrySet[Max + 1];
         int i = 0;
         int num = 0;
         do
         {
             int size = p.Rows[num].Size;
-            int num2 = checked(checked(size - 1) / 2);
+            int num2 = (size - 1) / 2;
             bool flag = size % 2 > 0;
             int num3 = num2;
-            for (int j = 0; j <= num3; j = checked(j + 1))
+            for (int j = 0; j <= num3; j++)
             {
                 if (j == num2 & flag)
                 {
@@ -222,14 +222,14 @@ public class Symmetry
                     Sets[i] = new SymmetrySet(new Cell[]
                     {
                         p.Rows[num].Members[j].Cell,
-                        p.Rows[num].Members[checked(checked(size - 1) - j)].Cell
+                        p.Rows[num].Members[size - 1 - j].Cell
                     });
                 }
 
-                i = checked(i + 1);
+                i++;
             }
 
-            num = checked(num + 1);
+            num++;
         } while (!(num > 8));
     }
 

@@ -11,7 +11,7 @@ public class SymmetrySet
         while (i < c.Length)
         {
             Cells[i] = c[i];
-            i = checked(i + 1);
+            i++;
         }
     }
 }

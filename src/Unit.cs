@@ -46,8 +46,8 @@ public class Unit : Constraint
     {
         get
         {
-            int num = checked(House.Size - 1);
-            for (int i = 0; i <= num; i = checked(i + 1))
+            int num = House.Size - 1;
+            for (int i = 0; i <= num; i++)
             {
                 if (Candidates[i].Available)
                 {
@@ -63,7 +63,7 @@ public class Unit : Constraint
     {
         get
         {
-            for (int i = checked(House.Size - 1); i >= 0; i = checked(i + -1))
+            for (int i = House.Size - 1; i >= 0; i--)
             {
                 if (Candidates[i].Available)
                 {
@@ -80,7 +80,7 @@ public class Unit : Constraint
     {
         House = h;
         Digit = d;
-        Index = checked(d - 1);
+        Index = d - 1;
     }
 
     public new void Reset()
@@ -113,8 +113,8 @@ public class Unit : Constraint
         if (Enabled)
         {
             Enabled = false;
-            int num = checked(House.Size - 1);
-            for (int i = 0; i <= num; i = checked(i + 1))
+            int num = House.Size - 1;
+            for (int i = 0; i <= num; i++)
             {
                 if (Candidates[i].Available)
                 {

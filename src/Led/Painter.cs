@@ -66,14 +66,14 @@ public class Painter
         }
 
         Index = index;
-        Caption = checked(index + 1).ToString();
-        Bounds = new Rectangle(checked(Index * 19), 0, 16, 20);
+        Caption = (index + 1).ToString();
+        Bounds = new Rectangle(Index * 19, 0, 16, 20);
         Lamp = new Rectangle(Bounds.X, Bounds.Y, 16, 6);
-        LampLight = checked(new Rectangle(Bounds.X + 1, Bounds.Y + 1, 14, 4));
-        LampShade = checked(new Rectangle(Bounds.X + 2, Bounds.Y + 2, 13, 3));
-        CaptionBack = checked(new Rectangle(Bounds.X + 1, Bounds.Y + 9, 16, 15));
-        X = checked(Bounds.X + 3);
-        Y = checked(Bounds.Y + 8);
+        LampLight = new Rectangle(Bounds.X + 1, Bounds.Y + 1, 14, 4);
+        LampShade = new Rectangle(Bounds.X + 2, Bounds.Y + 2, 13, 3);
+        CaptionBack = new Rectangle(Bounds.X + 1, Bounds.Y + 9, 16, 15);
+        X = Bounds.X + 3;
+        Y = Bounds.Y + 8;
     }
 
     public void Paint(System.Drawing.Graphics g, Color color)
