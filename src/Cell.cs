@@ -532,30 +532,27 @@ namespace Game
                 num++;
             }
             while (num <= 9);
-            HouseMember[] members = RowMbr.House.Members;
-            foreach (HouseMember housemember in members)
+            foreach (HouseMember member in RowMbr.House.Members)
             {
-                if (housemember.Index != RowMbr.Index)
+                if (member.Index != RowMbr.Index)
                 {
-                    housemember.Cell.Candidates[d - 1].Disable();
+                    member.Cell.Candidates[d - 1].Disable();
                 }
             }
 
-            members = AscMbr.House.Members;
-            foreach (HouseMember housemember2 in members)
+            foreach (HouseMember member in AscMbr.House.Members)
             {
-                if (housemember2.Index != AscMbr.Index)
+                if (member.Index != AscMbr.Index)
                 {
-                    housemember2.Cell.Candidates[d - 1].Disable();
+                    member.Cell.Candidates[d - 1].Disable();
                 }
             }
 
-            members = DesMbr.House.Members;
-            foreach (HouseMember housemember3 in members)
+            foreach (HouseMember member in DesMbr.House.Members)
             {
-                if (housemember3.Index != DesMbr.Index)
+                if (member.Index != DesMbr.Index)
                 {
-                    housemember3.Cell.Candidates[d - 1].Disable();
+                    member.Cell.Candidates[d - 1].Disable();
                 }
             }
         }
@@ -598,13 +595,12 @@ namespace Game
             IsHead = true;
             Root = p.Constraints[0];
             p.Constraints[Root.Size] = this;
-            Constraint root = Root;
-            root.Size = root.Size + 1;
+            Root.Size++;
             Head = this;
             InitialSize = s;
             if (s > 0)
             {
-                Candidates = new Candidate[s - 1 + 1];
+                Candidates = new Candidate[s];
             }
         }
 
@@ -623,8 +619,7 @@ namespace Game
                     Previous = Root.Previous;
                     Root.Previous = this;
                     Next = Root;
-                    Constraint root = Root;
-                    root.Size = root.Size + 1;
+                    Root.Size++;
                 }
                 else
                 {
@@ -649,8 +644,7 @@ namespace Game
                 IsCovered = true;
                 Next.Previous = Previous;
                 Previous.Next = Next;
-                Constraint root = Root;
-                root.Size = root.Size - 1;
+                Root.Size--;
                 for (Node down = Down; !down.IsHead; down = down.Down)
                 {
                     down.Peer1.Unlink();
@@ -674,8 +668,7 @@ namespace Game
                 Next.Previous = this;
                 Previous.Next = this;
                 IsCovered = false;
-                Constraint root = Root;
-                root.Size = root.Size + 1;
+                Root.Size++;
             }
         }
 

@@ -51,8 +51,7 @@ namespace Game
         }
         private void CheckDigits(int sp)
         {
-            int lim = this.House.Size - 1;
-            for (int i = sp; i <= lim; i++)
+            for (int i = sp; i < this.House.Size; i++)
             {
                 if (i != this.MemberIndex)
                 {

@@ -61,7 +61,7 @@ namespace Game
             this.Mask = new BitMask(false);
             this.NextSmaller = null;
             this.NextBigger = null;
-            this.Members = new HouseMember[s - 1 + 1];
+            this.Members = new HouseMember[s];
             this.PlacementDisables[0] = -1;
             this.PlacementDisables[1] = -1;
             this.PlacementDisables[2] = -1;

@@ -49,7 +49,7 @@ public class Symmetry
         {
             Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i] });
             i++;
-        } while (!(i > Puzzle.CellMax));
+        } while (i <= Puzzle.CellMax);
     }
 
     private void InitR180(Puzzle p)
@@ -61,7 +61,7 @@ public class Symmetry
         {
             Sets[i] = new SymmetrySet(new Cell[] { p.Cells[i], p.Cells[Puzzle.CellMax - i] });
             i++;
-        } while (!(i > 29));
+        } while (i <= 29);
         Sets[30] = new SymmetrySet(new Cell[] { p.Cells[30] });
     }
 
@@ -117,8 +117,7 @@ public class Symmetry
         int num = 0;
         do
         {
-            int num2 = p.Rows[num].Size - 1;
-            for (int j = 0; j <= num2; j++)
+            for (int j = 0; j < p.Rows[num].Size; j++)
             {
                 if (num < 4)
                 {
@@ -136,7 +135,7 @@ public class Symmetry
             }
 
             num++;
-        } while (!(num > 4));
+        } while (num <= 4);
     }
 
     private void InitMAsc(Puzzle p)
@@ -147,8 +146,7 @@ public class Symmetry
         int num = 0;
         do
         {
-            int num2 = p.Ascs[num].Size - 1;
-            for (int j = 0; j <= num2; j++)
+            for (int j = 0; j < p.Ascs[num].Size; j++)
             {
                 if (num < 4)
                 {
@@ -166,7 +164,7 @@ public class Symmetry
             }
 
             num++;
-        } while (!(num > 4));
+        } while (num <= 4);
     }
 
     private void InitMDes(Puzzle p)
@@ -177,8 +175,7 @@ public class Symmetry
         int num = 0;
         do
         {
-            int num2 = p.Dess[num].Size - 1;
-            for (int j = 0; j <= num2; j++)
+            for (int j = 0; j < p.Dess[num].Size; j++)
             {
                 if (num < 4)
                 {
@@ -196,7 +193,7 @@ public class Symmetry
             }
 
             num++;
-        } while (!(num > 4));
+        } while (num <= 4);
     }
 
     private void InitMVer(Puzzle p)
@@ -210,8 +207,7 @@ public class Symmetry
             int size = p.Rows[num].Size;
             int num2 = (size - 1) / 2;
             bool flag = size % 2 > 0;
-            int num3 = num2;
-            for (int j = 0; j <= num3; j++)
+            for (int j = 0; j <= num2; j++)
             {
                 if (j == num2 & flag)
                 {
@@ -230,7 +226,7 @@ public class Symmetry
             }
 
             num++;
-        } while (!(num > 8));
+        } while (num <= 8);
     }
 
     public SymmetrySet ClearRandomSetGivens(Random random, ref int givensCount)

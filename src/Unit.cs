@@ -46,8 +46,7 @@ public class Unit : Constraint
     {
         get
         {
-            int num = House.Size - 1;
-            for (int i = 0; i <= num; i++)
+            for (int i = 0; i < House.Size; i++)
             {
                 if (Candidates[i].Available)
                 {
@@ -83,7 +82,7 @@ public class Unit : Constraint
         Index = d - 1;
     }
 
-    public new void Reset()
+    public void Reset()
     {
         Enabled = true;
         Placed = false;
@@ -113,8 +112,7 @@ public class Unit : Constraint
         if (Enabled)
         {
             Enabled = false;
-            int num = House.Size - 1;
-            for (int i = 0; i <= num; i++)
+            for (int i = 0; i < House.Size; i++)
             {
                 if (Candidates[i].Available)
                 {
