@@ -11,7 +11,7 @@ namespace Game
         private static long MaxValue = 0L;
         private long Bits;
 
-        public string A
+        public string RowText
         {
             get
             {
@@ -284,13 +284,13 @@ namespace Game
                 BitMask.Enumerator.ClassInitialized = true;
             }
 
-            public Enumerator(long vl)
+            public Enumerator(long value)
             {
                 if (!BitMask.Enumerator.ClassInitialized)
                 {
                     BitMask.Enumerator.Initialize();
                 }
-                Value = vl;
+                Value = value;
                 Index = -1;
             }
 

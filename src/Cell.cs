@@ -388,8 +388,8 @@ namespace Game
 
             if (my >= Y && my <= Y + Puzzle.CellTipHeight - 1)
             {
-                int num = (mx >= X + Puzzle.CellHalfWidth) ? mx - (X + Puzzle.CellHalfWidth) : X + Puzzle.CellHalfWidth - mx;
-                return my >= Y + num * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
+                int fromCentre = (mx >= X + Puzzle.CellHalfWidth) ? mx - (X + Puzzle.CellHalfWidth) : X + Puzzle.CellHalfWidth - mx;
+                return my >= Y + fromCentre * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
             }
 
             if (my >= Y + Puzzle.CellTipHeight && my <= Y + Puzzle.CellHeight)
@@ -399,8 +399,8 @@ namespace Game
 
             if (my >= Y + Puzzle.CellHeight + 1 && my <= Y + Puzzle.CellFullHeight)
             {
-                int num2 = (mx < X + Puzzle.CellHalfWidth) ? mx - X : X + Puzzle.CellWidth - mx;
-                return my < Y + Puzzle.CellHeight + num2 * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
+                int fromSide = (mx < X + Puzzle.CellHalfWidth) ? mx - X : X + Puzzle.CellWidth - mx;
+                return my < Y + Puzzle.CellHeight + fromSide * Puzzle.CellTipHeight / Puzzle.CellHalfWidth;
             }
 
             return false;
@@ -443,27 +443,27 @@ namespace Game
                 return 0;
             }
 
-            int num = 0;
-            int num2 = 0;
+            int count = 0;
+            int i = 0;
             while (true)
             {
-                if (Candidates[num2].Available)
+                if (Candidates[i].Available)
                 {
-                    num++;
-                    if (num == ix)
+                    count++;
+                    if (count == ix)
                     {
                         break;
                     }
                 }
 
-                num2++;
-                if (num2 > 8)
+                i++;
+                if (i > 8)
                 {
                     return 0;
                 }
             }
 
-            return num2 + 1;
+            return i + 1;
         }
 
         public bool PlaceLastCandidate()

@@ -120,9 +120,9 @@ namespace Game
                         break;
                     }
             }
-            for (int n1 = 0; n1 <= 8; n1++)
+            for (int i = 0; i <= 8; i++)
             {
-                this.Units[n1] = new Unit(this, n1 + 1, s, p);
+                this.Units[i] = new Unit(this, i + 1, s, p);
             }
         }
         public void Reset()
@@ -187,20 +187,20 @@ namespace Game
         }
         public void SetRequired(int d, bool place)
         {
-            int mData = d - 1;
+            int digitIndex = d - 1;
             if (place)
             {
-                this.Units[mData].Placed = true;
+                this.Units[digitIndex].Placed = true;
             }
-            if (mData < this.RqLo)
+            if (digitIndex < this.RqLo)
             {
-                this.RqLo = mData;
+                this.RqLo = digitIndex;
             }
-            if (mData > this.RqHi)
+            if (digitIndex > this.RqHi)
             {
-                this.RqHi = mData;
+                this.RqHi = digitIndex;
             }
-            int dis = this.PlacementDisables[mData];
+            int dis = this.PlacementDisables[digitIndex];
             if (dis >= 0)
             {
                 if (dis > 4)

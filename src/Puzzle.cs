@@ -677,25 +677,25 @@ namespace Game
             if (this.Solved)
                 return Language.PuzzleSolved;
 
-            string htmlLine = null;
+            string reply = null;
 
-            if (this.GetNakedSingle(execute, ref htmlLine))
-                return htmlLine;
+            if (this.GetNakedSingle(execute, ref reply))
+                return reply;
 
-            else if (this.GetHiddenSingle(execute, ref htmlLine))
-                return htmlLine;
+            else if (this.GetHiddenSingle(execute, ref reply))
+                return reply;
 
-            else if (this.GetRangeReduction(execute, ref htmlLine))
-                return htmlLine;
+            else if (this.GetRangeReduction(execute, ref reply))
+                return reply;
 
-            else if (this.GetTriangulation(execute, ref htmlLine))
-                return htmlLine;
+            else if (this.GetTriangulation(execute, ref reply))
+                return reply;
 
-            else if (this.GetNakedPair(execute, ref htmlLine))
-                return htmlLine;
+            else if (this.GetNakedPair(execute, ref reply))
+                return reply;
 
-            else if (this.GetGateway(execute, ref htmlLine))
-                return htmlLine;
+            else if (this.GetGateway(execute, ref reply))
+                return reply;
 
             return Language.NoMoreHints;
         }
@@ -718,14 +718,14 @@ namespace Game
         private bool GetHiddenSingle(bool execute, ref string reply)
         {
             foreach (House house in this.Houses)
-                foreach (Unit obj in house.Units)
-                    if (obj.IsHiddenSingle)
+                foreach (Unit unit in house.Units)
+                    if (unit.IsHiddenSingle)
                     {
-                        Candidate first = obj.FirstAvailable;
+                        Candidate first = unit.FirstAvailable;
                         if (execute)
-                            first.Cell.SetDigit(obj.Digit);
+                            first.Cell.SetDigit(unit.Digit);
 
-                        reply = Language.Substitute(Language.HiddenSingle, new object[] { obj.Digit, house.Name });
+                        reply = Language.Substitute(Language.HiddenSingle, new object[] { unit.Digit, house.Name });
                         this.SetSelected(first.Cell);
                         return true;
                     }
@@ -736,31 +736,31 @@ namespace Game
         {
             foreach (House house in this.Houses)
             {
-                for (int i2 = 0; i2 <= 3; i2++)
+                for (int i = 0; i <= 3; i++)
                 {
-                    if (i2 < house.OptLo && house.Units[i2].CandidatesLeft > 0)
+                    if (i < house.OptLo && house.Units[i].CandidatesLeft > 0)
                     {
                         if (execute)
                         {
-                            Candidate[] cand = house.Units[i2].Candidates;
+                            Candidate[] cand = house.Units[i].Candidates;
                             foreach (Candidate candidate in cand)
                                 candidate.Disable();
                         }
-                        reply = Language.Substitute(Language.RangeReduction, new object[] { i2 + 1, house.Name });
+                        reply = Language.Substitute(Language.RangeReduction, new object[] { i + 1, house.Name });
                         return true;
                     }
                 }
-                for (int i3 = 8; i3 >= 5; i3--)
+                for (int i = 8; i >= 5; i--)
                 {
-                    if (i3 > house.OptHi && house.Units[i3].CandidatesLeft > 0)
+                    if (i > house.OptHi && house.Units[i].CandidatesLeft > 0)
                     {
                         if (execute)
                         {
-                            Candidate[] cand2 = house.Units[i3].Candidates;
-                            foreach (Candidate candidate2 in cand2)
-                                candidate2.Disable();
+                            Candidate[] cand = house.Units[i].Candidates;
+                            foreach (Candidate candidate in cand)
+                                candidate.Disable();
                         }
-                        reply = Language.Substitute(Language.RangeReduction, new object[] { i3 + 1, house.Name });
+                        reply = Language.Substitute(Language.RangeReduction, new object[] { i + 1, house.Name });
                         return true;
                     }
                 }
@@ -772,25 +772,25 @@ namespace Game
         {
             foreach (House house in this.Houses)
             {
-                for (int i2 = 1; i2 <= 9; i2++)
+                for (int digit = 1; digit <= 9; digit++)
                 {
-                    if (house.Units[i2 - 1].IsConjugatePair)
+                    if (house.Units[digit - 1].IsConjugatePair)
                     {
-                        Candidate firstAvailable = house.Units[i2 - 1].FirstAvailable;
-                        Candidate lastAvailable = house.Units[i2 - 1].LastAvailable;
+                        Candidate firstAvailable = house.Units[digit - 1].FirstAvailable;
+                        Candidate lastAvailable = house.Units[digit - 1].LastAvailable;
                         BitMask bitMask = firstAvailable.Cell.PeerMask.And(lastAvailable.Cell.PeerMask).And(house.Mask.GetComplement());
                         bool result = false;
                         if (bitMask.Count > 0)
                         {
                             foreach (int index in bitMask)
                             {
-                                Candidate candidate = this.Cells[index].Candidates[i2 - 1];
+                                Candidate candidate = this.Cells[index].Candidates[digit - 1];
                                 if (candidate.Available)
                                 {
                                     if (execute)
                                         candidate.Disable();
 
-                                    reply = Language.Substitute(Language.Triangulation, new object[] { i2, house.Name });
+                                    reply = Language.Substitute(Language.Triangulation, new object[] { digit, house.Name });
                                     this.SetSelected(candidate.Cell);
                                     result = true;
                                 }
@@ -841,33 +841,33 @@ namespace Game
 
         private bool GetGateway(bool execute, ref string reply)
         {
-            var W = new Gateway();
-            foreach (House thishouse in this.Houses)
+            var gateway = new Gateway();
+            foreach (House house in this.Houses)
             {
-                W.House = thishouse;
-                for (int i = 0; i <= W.House.RqLo - 2; i++)
+                gateway.House = house;
+                for (int i = 0; i <= gateway.House.RqLo - 2; i++)
                 {
-                    int j = W.GetUnplacable(i, i + 1, W.House.RqLo - 1);
+                    int j = gateway.GetUnplacable(i, i + 1, gateway.House.RqLo - 1);
                     if (j >= 0)
                     {
-                        Candidate item = W.House.Members[j].Cell.Candidates[i];
+                        Candidate item = gateway.House.Members[j].Cell.Candidates[i];
                         if (execute)
                             item.Disable();
-                        reply = Language.Substitute(Language.GatewayReduction, new object[] { item.Digit, W.House.Name });
+                        reply = Language.Substitute(Language.GatewayReduction, new object[] { item.Digit, gateway.House.Name });
 
                         this.SetSelected(item.Cell);
                         return true;
                     }
                 }
-                for (int i = 8; i >= W.House.RqHi + 2; i--)
+                for (int i = 8; i >= gateway.House.RqHi + 2; i--)
                 {
-                    int j = W.GetUnplacable(i, W.House.RqHi + 1, i - 1);
+                    int j = gateway.GetUnplacable(i, gateway.House.RqHi + 1, i - 1);
                     if (j >= 0)
                     {
-                        Candidate item = W.House.Members[j].Cell.Candidates[i];
+                        Candidate item = gateway.House.Members[j].Cell.Candidates[i];
                         if (execute)
                             item.Disable();
-                        reply = Language.Substitute(Language.GatewayReduction,new object[] { item.Digit, W.House.Name });
+                        reply = Language.Substitute(Language.GatewayReduction,new object[] { item.Digit, gateway.House.Name });
 
                         this.SetSelected(item.Cell);
                         return true;

@@ -205,11 +205,11 @@ public class Symmetry
         do
         {
             int size = p.Rows[num].Size;
-            int num2 = (size - 1) / 2;
-            bool flag = size % 2 > 0;
-            for (int j = 0; j <= num2; j++)
+            int middle = (size - 1) / 2;
+            bool odd = size % 2 > 0;
+            for (int j = 0; j <= middle; j++)
             {
-                if (j == num2 & flag)
+                if (j == middle & odd)
                 {
                     Sets[i] = new SymmetrySet(new Cell[] { p.Rows[num].Members[j].Cell });
                 }
