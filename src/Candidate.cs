@@ -96,12 +96,12 @@ namespace Game
                 case 5:
                 case 8:
                     {
-                        X = Cell.X + Game.Puzzle.CellHalfWidth - 5;
+                        X = Cell.X + Puzzle.CellHalfWidth - 5;
                         break;
                     }
                 default:
                     {
-                        X = Cell.X + Game.Puzzle.CellWidth - 17;
+                        X = Cell.X + Puzzle.CellWidth - 17;
                         break;
                     }
             }
@@ -112,19 +112,19 @@ namespace Game
                 case 2:
                 case 3:
                     {
-                        Y = Cell.Y + Game.Puzzle.CellTipHeight - 3;
+                        Y = Cell.Y + Puzzle.CellTipHeight - 3;
                         break;
                     }
                 case 4:
                 case 5:
                 case 6:
                     {
-                        Y = Cell.Y + Game.Puzzle.CellTipHeight + Game.Puzzle.CellSide / 2 - 6;
+                        Y = Cell.Y + Puzzle.CellTipHeight + Puzzle.CellSide / 2 - 6;
                         break;
                     }
                 default:
                     {
-                        Y = Cell.Y + Game.Puzzle.CellHeight - 10;
+                        Y = Cell.Y + Puzzle.CellHeight - 10;
                         break;
                     }
             }

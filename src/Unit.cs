@@ -20,7 +20,7 @@ public class Unit : Constraint
     {
         get
         {
-            if (Placed | !(CandidatesLeft == 1) | !IsRequired)
+            if (Placed | CandidatesLeft != 1 | !IsRequired)
             {
                 return false;
             }
@@ -33,7 +33,7 @@ public class Unit : Constraint
     {
         get
         {
-            if (Placed | !(CandidatesLeft == 2) | !IsRequired)
+            if (Placed | CandidatesLeft != 2 | !IsRequired)
             {
                 return false;
             }
