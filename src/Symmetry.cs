@@ -229,7 +229,7 @@ public class Symmetry
         } while (num <= 8);
     }
 
-    public SymmetrySet ClearRandomSetGivens(Random random, ref int givensCount)
+    public SymmetrySet ClearRandomSetGivens(Random random, ref int availableKills)
     {
         int i = random.Next(Sets.Length);
         while (!Sets[i].Cells[0].CanClear)
@@ -246,7 +246,7 @@ public class Symmetry
         {
             symmetrySet.Cells[j].CanClear = false;
             symmetrySet.Cells[j].Given = 0;
-            givensCount = givensCount - 1;
+            availableKills--;
         }
 
         return symmetrySet;

@@ -35,7 +35,7 @@ public class PuzzleMenuTests
         }
         p.SelectSymmetry(SymmetryType.R180);
         p.FindRandomPuzzle(2);
-        Assert.All(p.Cells, c => Assert.Equal(c.Given > 0, p.Cells[60 - c.Index].Given > 0));
+        Assert.All(p.Cells, c => Assert.Equal(c.Given > 0, p.Cells[Puzzle.CellMax - c.Index].Given > 0));
     }
 
     [Fact]
